@@ -78,7 +78,7 @@ Partial Public Class Trabajadores
         Dim Instalaciones() As String
         Dim iLen As Integer
 
-        Instalaciones = CargarInstalaciones(CodUsuario, My.Settings.Password)
+        Instalaciones = WebService.CargarInstalaciones(CodUsuario, My.Settings.Password)
         ' With no sites the combo stays empty and only a message is shown.
         If Instalaciones.Count > 0 Then
             Dim NumDatos As Integer
@@ -100,7 +100,7 @@ Partial Public Class Trabajadores
         Dim CodigoIdioma As String
 
         IdCentro = ObtenerCodigoCentro(cbo_Instalacion.Text)
-        CodigoIdioma = DevolverString("SELECT IDIOMA FROM INSTALACIONES WHERE CODINSTALACION =" & IdCentro, My.Settings.Password)
+        CodigoIdioma = WebService.DevolverString("SELECT IDIOMA FROM INSTALACIONES WHERE CODINSTALACION =" & IdCentro, My.Settings.Password)
         ' Sites whose language is PT are not refreshed at all.
         If CodigoIdioma <> "PT" Then
 
@@ -209,7 +209,7 @@ Partial Public Class Trabajadores
         ' day-first date format.
         PrimerDiaMes = CDate("01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo())
 
-        DtDatos = ObtenerDatosEnvioUnico(FechaMes, Instalaciones, FiltroDepartamento, My.Settings.Password)
+        DtDatos = WebService.ObtenerDatosEnvioUnico(FechaMes, Instalaciones, FiltroDepartamento, My.Settings.Password)
         Grid_Datos.Rows.Clear()
         Dim NumDatos As Integer
         Dim contador As Double = 0
@@ -379,7 +379,7 @@ Partial Public Class Trabajadores
                               ," & Replace(PorcentajeReduccion, ",", ".") & "," & Replace(PorcentajeHorasJC, ",", ".") & ",'" & Replace(DtDatos.Rows(iLen).Item("TIPO").ToString, "'", "''") & "')"
                     Dim Resultado As String
 
-                    Resultado = InsercionUpdate(Instruccion, My.Settings.Password)
+                    Resultado = WebService.InsercionUpdate(Instruccion, My.Settings.Password)
                 End If
             End If
 
