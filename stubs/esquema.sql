@@ -54,3 +54,157 @@ CREATE TABLE horarios.trabajador (
     activo integer,
     fecha_baja timestamp(0)
 );
+
+-- Actualizar: las horas del mes y sus seis pestañas.
+CREATE TABLE sidecu1.trabajadores_envio_unico (
+    fecha timestamp(0),
+    codigo_trabajador varchar(20),
+    codigo_trabajador_a3 varchar(20),
+    fecha_inicio timestamp(0),
+    horas_contrato numeric,
+    horas_extra numeric,
+    horas_propuesta numeric,
+    porcentaje numeric,
+    dni varchar(20),
+    codinstalacion integer,
+    horas_jc numeric,
+    fecha_baja timestamp(0),
+    porc_contrato numeric,
+    porc_reducc_act numeric,
+    porc_reducc_nuevo numeric,
+    cambios_mes_anterior varchar(20),
+    numpropuesta numeric,
+    fechaenvio timestamp(0),
+    PRIMARY KEY (codigo_trabajador, fecha)
+);
+CREATE TABLE sidecu1.trabajador_horas_extra (
+    codigo_trabajador varchar(20),
+    fecha timestamp(0),
+    horas numeric,
+    importe numeric,
+    concepto_libra integer,
+    centro_id integer,
+    tipo_hora varchar(20)
+);
+CREATE TABLE sidecu1.trabajadores_precios_pactados (
+    codigo_trabajador varchar(20),
+    fecha timestamp(0),
+    horas numeric,
+    importe numeric,
+    importe_calculado numeric,
+    importe_nuevo numeric,
+    concepto_libra varchar(10)
+);
+CREATE TABLE sidecu1.trabajadores_dias_efectivos (
+    codigo_productor varchar(20),
+    fecha timestamp(0),
+    dia_seguido integer
+);
+
+ALTER TABLE horarios.trabajador
+    ADD jornada_completa integer,
+    ADD id_form_h_pactadas integer,
+    ADD horas_pactadas_garantizadas numeric;
+CREATE TABLE horarios.convenio_categoria (
+    convenio_id integer,
+    convenio_categoria_id integer,
+    nombre varchar(50),
+    minutos_jornada_completa numeric,
+    PRIMARY KEY (convenio_id, convenio_categoria_id)
+);
+-- Contratos de cada trabajador (FECHA_FIN 31/12/2100 cuando no tiene baja).
+CREATE TABLE horarios.trabajador_laboral (
+    trabajador_laboral_id integer PRIMARY KEY,
+    trabajador_id integer,
+    codigo_productor varchar(20),
+    centro_id integer,
+    fecha_inicio timestamp(0),
+    fecha_fin timestamp(0),
+    horas_semanales numeric,
+    convenio_id integer,
+    categoria_id integer,
+    alta_baja_variacion_id integer
+);
+CREATE TABLE horarios.trabajador_contrato_libra (
+    codigo_trabajador varchar(20),
+    fecha_alta timestamp(0),
+    fecha_baja timestamp(0)
+);
+CREATE TABLE horarios.actividad (
+    actividad_id integer PRIMARY KEY,
+    nombre varchar(50),
+    centro_id integer,
+    clave_interna varchar(20),
+    tipo varchar(20)  -- AADD, PADEL, CURSOS, PT o FORMADOR: la columna de Precios Pactados
+);
+CREATE TABLE horarios.trabajador_actividad (
+    trabajador_id integer,
+    actividad_id integer,
+    precio_hora numeric
+);
+-- Planificación: cada fila es una sesión (DURACION en minutos) con hasta seis trabajadores:
+-- 1 contrato, 2, 5 y 6 interinidades, 3 horas extra, 4 sin coste.
+CREATE TABLE horarios.planificacion_sala (
+    planificacion_id serial PRIMARY KEY,
+    fecha timestamp(0),
+    actividad_id integer,
+    duracion numeric,
+    trabajador1_id integer,
+    trabajador2_id integer,
+    trabajador3_id integer,
+    trabajador4_id integer,
+    trabajador5_id integer,
+    trabajador6_id integer
+);
+CREATE TABLE horarios.trabajador_horas_semanales (
+    codigo_productor numeric,
+    centro_id integer,
+    fecha_inicio timestamp(0),
+    fecha_fin timestamp(0),
+    dias integer,
+    horas_contrato numeric,
+    horas_int1 numeric,
+    horas_int2 numeric,
+    horas_int3 numeric,
+    horas_extra numeric
+);
+CREATE TABLE horarios.trabajador_vacacion (
+    trabajador_id integer,
+    centro_id integer,
+    fecha_inicio timestamp(0),
+    fecha_fin timestamp(0)
+);
+CREATE TABLE horarios.promedio_vacaciones (
+    codigo_productor varchar(20),
+    trabajador_id integer,
+    duracion numeric,
+    fecha timestamp(0)
+);
+CREATE TABLE horarios.cuadro_promedios_detalle (
+    centro_id integer,
+    fecha timestamp(0),
+    trabajador_id integer,
+    codigo_productor varchar(20),
+    actividad_id integer,
+    actividad varchar(50),
+    precio_hora numeric,
+    horas numeric,
+    total numeric
+);
+CREATE TABLE horarios.horas_nocturnidad_detalle (
+    trabajador_id integer,
+    codigo_productor varchar(20),
+    fecha timestamp(0),
+    horas numeric
+);
+CREATE TABLE libra.rh_trabajador_alta_baja (
+    codigo_trabajador varchar(20),
+    fecha_validez timestamp(0),
+    tipo_fecha varchar(1)
+);
+
+-- Oracle convierte los tipos en NVL(CODIGO_PRODUCTOR, 0) y en NVL(fecha, TO_DATE(...)); orafce no.
+CREATE FUNCTION sidecu1.nvl(character varying, integer) RETURNS character varying
+    LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2::text) $$;
+CREATE FUNCTION sidecu1.nvl(timestamp, timestamp) RETURNS timestamp
+    LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2) $$;

@@ -54,7 +54,7 @@ Public Class InicioSesion
         End Using
         Assert.NotNull(Abierta)
         Assert.Equal("Horas Trabajadores", Abierta.Text)
-        Assert.Equal({"OVIEDO", "GIJON"}, Instalaciones)
+        Assert.Equal({"OVIEDO", "GIJON", "LISBOA"}, Instalaciones)
         Assert.Equal(1, Campo(Abierta, "CodUsuario"))
         Assert.Equal(5, Campo(Abierta, "CodInstalacion"))
     End Sub

@@ -6,7 +6,6 @@ Namespace WebServiceEnvioUnico
 
     Public Class WebService1SoapClient
 
-        Private Const Pendiente3 As String = "Pendiente: issue «Actualizar: the month's refresh and its six tabs»"
         Private Const Pendiente4 As String = "Pendiente: issue «Validar, Eliminar Propuesta and the Envío Único detail window»"
         Private Const Pendiente6 As String = "Pendiente: issue «Payroll files: Ficheros Nóminas, Gastos Desplazamiento Todos and Plus Festivo»"
 
@@ -23,9 +22,15 @@ Namespace WebServiceEnvioUnico
             Return Dt.Rows(0)(0).ToString()
         End Function
 
-        ' Ejecuta una instrucción del programa; devuelve el número de filas afectadas.
+        ' Ejecuta una instrucción del programa; devuelve el número de filas afectadas o, si la base de datos
+        ' la rechaza (una clave repetida, por ejemplo), el texto del error: el programa lo recoge como
+        ' incidencia y sigue.
         Public Function InsercionUpdate(ByVal Sql As String, ByVal Pass As String) As String
-            Return BaseDatos.Ejecutar(BaseDatos.Traducir(Sql)).ToString()
+            Try
+                Return BaseDatos.Ejecutar(BaseDatos.Traducir(Sql)).ToString()
+            Catch ex As Npgsql.PostgresException
+                Return ex.Message
+            End Try
         End Function
 #End Region
 
@@ -59,44 +64,148 @@ Namespace WebServiceEnvioUnico
 #End Region
 
 #Region "Actualizar"
+        ' Primer día del mes de un texto MMYYYY.
+        Private Shared Function PrimerDia(ByVal FiltroFecha As String) As Date
+            Return New Date(CInt(FiltroFecha.Substring(2, 4)), CInt(FiltroFecha.Substring(0, 2)), 1)
+        End Function
+
+        ' Lee HORARIOS.PLANIFICACION_SALA (DURACION en minutos), TRABAJADOR, TRABAJADOR_LABORAL y
+        ' PROMEDIO_VACACIONES; rehace HORARIOS.TRABAJADOR_HORAS_SEMANALES de la instalación: una fila por
+        ' trabajador y semana de lunes a domingo del mes. Como AccesoBD.HorasSemanaParcial: TRABAJADOR1 da
+        ' las horas de contrato (más el promedio de vacaciones de la semana, 39 como máximo, y sin los días
+        ' de vacaciones), 2, 5 y 6 las tres interinidades, 3 las horas extra. DIAS: días de la semana con
+        ' contrato.
         Public Sub ActualizarDelGestorHorarios(ByVal Mes As String, ByVal Año As String, ByVal Instalacion As Integer, ByVal CodUsuario As Integer, ByVal Pass As String)
-            Throw New NotImplementedException(Pendiente3)
+            Const Semanas As String = "(SELECT s::timestamp(0) lunes FROM generate_series(date_trunc('week', @p1::timestamp), date_trunc('week', @p1::timestamp + interval '1 month' - interval '1 day'), interval '7 days') s)"
+            BaseDatos.Ejecutar("DELETE FROM horarios.trabajador_horas_semanales WHERE centro_id = @p0 AND fecha_inicio IN " & Semanas & ";
+                INSERT INTO horarios.trabajador_horas_semanales (codigo_productor, centro_id, fecha_inicio, fecha_fin, dias, horas_contrato, horas_int1, horas_int2, horas_int3, horas_extra)
+                SELECT codigo_productor, centro_id, lunes, lunes + interval '6 days', dias, h1 + vac, h2, h5, h6, h3 FROM (
+                    SELECT t.codigo_productor::numeric codigo_productor, t.centro_id, s.lunes,
+                        (SELECT count(*) FROM generate_series(s.lunes, s.lunes + interval '6 days', interval '1 day') d
+                          WHERE EXISTS (SELECT 1 FROM horarios.trabajador_laboral tl WHERE tl.trabajador_id = t.trabajador_id AND d BETWEEN date_trunc('day', tl.fecha_inicio) AND tl.fecha_fin)) dias,
+                        coalesce(sum(p.duracion) FILTER (WHERE p.trabajador1_id = t.trabajador_id), 0) / 60 h1,
+                        coalesce(sum(p.duracion) FILTER (WHERE p.trabajador2_id = t.trabajador_id), 0) / 60 h2,
+                        coalesce(sum(p.duracion) FILTER (WHERE p.trabajador3_id = t.trabajador_id), 0) / 60 h3,
+                        coalesce(sum(p.duracion) FILTER (WHERE p.trabajador5_id = t.trabajador_id), 0) / 60 h5,
+                        coalesce(sum(p.duracion) FILTER (WHERE p.trabajador6_id = t.trabajador_id), 0) / 60 h6,
+                        (SELECT least(coalesce(sum(v.duracion), 0) / 60, 39) FROM horarios.promedio_vacaciones v
+                          WHERE v.trabajador_id = t.trabajador_id AND v.fecha >= s.lunes AND v.fecha < s.lunes + interval '7 days') vac
+                    FROM horarios.trabajador t CROSS JOIN " & Semanas & " s
+                    LEFT JOIN horarios.planificacion_sala p ON p.fecha >= s.lunes AND p.fecha < s.lunes + interval '7 days'
+                         AND t.trabajador_id IN (p.trabajador1_id, p.trabajador2_id, p.trabajador3_id, p.trabajador5_id, p.trabajador6_id)
+                         AND NOT EXISTS (SELECT 1 FROM horarios.promedio_vacaciones v WHERE v.codigo_productor = t.codigo_productor AND v.fecha = date_trunc('day', p.fecha))
+                    WHERE t.centro_id = @p0 AND t.codigo_productor <> '0' AND t.nombre NOT LIKE 'Sin Trabajador'
+                    GROUP BY t.trabajador_id, t.codigo_productor, t.centro_id, s.lunes) x
+                WHERE dias > 0 OR h1 + h2 + h3 + h5 + h6 + vac > 0", Instalacion, New Date(CInt(Año), CInt(Mes), 1))
         End Sub
 
+        ' HORARIOS.TRABAJADOR_VACACION: las vacaciones que empiezan o acaban en el mes, de los trabajadores
+        ' de esas instalaciones.
         Public Function ObtenerVacaciones(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT t.codigo_productor, v.fecha_inicio, v.fecha_fin FROM horarios.trabajador_vacacion v
+                INNER JOIN horarios.trabajador t ON (t.trabajador_id = v.trabajador_id)
+                WHERE (to_char(v.fecha_inicio, 'MMYYYY') = @p0 OR to_char(v.fecha_fin, 'MMYYYY') = @p0) AND t.centro_id " & Instalaciones & "
+                ORDER BY t.codigo_productor, v.fecha_inicio", FiltroFecha)
         End Function
 
+        ' HORARIOS.TRABAJADOR_CONTRATO_LIBRA (recién rellenada), TRABAJADOR y TRABAJADOR_HORAS_SEMANALES: una
+        ' fila por trabajador de esas instalaciones. MEDIA1 suma las horas semanales por sus DIAS y DIAS
+        ' suma los días, sobre las semanas del mes (MEDIA1 / DIAS es la media de horas semanales). TIPO es
+        ' «Anterior» para quien entró desde el lunes anterior al 24 del mes pasado (el corte de ese mes,
+        ' Funciones.ObtenerLunesAnteriorAl24): sus semanas empiezan en ese lunes, como en DetalleTrabajador.
         Public Function CrearTablaEnvioUnico(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Dim Inicio, Fin As Date
+            Funciones.ObtenerRangoSemanal(FiltroFecha, Inicio, Fin)
+            Dim Anterior As String = "(cl.fecha_alta >= @p1 AND cl.fecha_alta < @p0)"
+            Return BaseDatos.Tabla("SELECT cl.codigo_trabajador codigo_productor, cl.fecha_alta, nvl(cl.fecha_baja, TIMESTAMP '2100-12-31') fecha_baja,
+                    t.nif dni, t.centro_id, nvl(sum(h.horas_extra), 0) horas_extra,
+                    sum((nvl(h.horas_contrato, 0) + nvl(h.horas_int1, 0) + nvl(h.horas_int2, 0) + nvl(h.horas_int3, 0)) * h.dias) media1,
+                    nvl(sum(h.dias), 0) dias, CASE WHEN " & Anterior & " THEN 'Anterior' ELSE '' END tipo
+                FROM horarios.trabajador_contrato_libra cl
+                INNER JOIN horarios.trabajador t ON (t.codigo_productor = cl.codigo_trabajador)
+                LEFT JOIN horarios.trabajador_horas_semanales h ON (h.codigo_productor::text = cl.codigo_trabajador
+                     AND h.fecha_inicio >= CASE WHEN " & Anterior & " THEN @p1 ELSE @p2 END AND h.fecha_inicio < @p3)
+                WHERE t.centro_id " & Instalaciones & "
+                GROUP BY cl.codigo_trabajador, cl.fecha_alta, cl.fecha_baja, t.nif, t.centro_id
+                ORDER BY cl.codigo_trabajador", PrimerDia(FiltroFecha), Funciones.ObtenerLunesAnteriorAl24(Inicio), Inicio, Fin)
         End Function
 
+        ' TRABAJADORES_ENVIO_UNICO del mes y de esas instalaciones, con el filtro de departamento del
+        ' programa añadido; NOMBRE sale de HORARIOS.TRABAJADOR.
         Public Function ObtenerDatosEnvioUnico(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal FiltroDepartamento As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT codigo_trabajador, fecha_inicio, nvl(fecha_baja, TIMESTAMP '1900-01-01') fecha_baja,
+                    (SELECT max(t.nombre) FROM horarios.trabajador t WHERE t.codigo_productor_a3 = eu.codigo_trabajador) nombre,
+                    porc_contrato, horas_propuesta, porcentaje, porc_reducc_act, porc_reducc_nuevo, dni,
+                    nvl(numpropuesta, 0) numpropuesta, cambios_mes_anterior
+                FROM trabajadores_envio_unico eu
+                WHERE to_char(fecha, 'MMYYYY') = @p0 AND codinstalacion " & Instalaciones & " " & FiltroDepartamento & "
+                ORDER BY nombre", FiltroFecha)
         End Function
 
+        ' HORARIOS.CUADRO_PROMEDIOS_DETALLE y ACTIVIDAD: por trabajador de esas instalaciones con filas en
+        ' el mes, su código, su nombre y los importes según el tipo de la actividad; las filas de
+        ' ACTIVIDAD_ID 0 (las que escribe PreciosPactados) van a REGULARIZACION.
         Public Function CargarGridPactados(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT c.codigo_productor codigo, max(t.nombre) nombre,
+                    sum(CASE WHEN a.tipo = 'AADD' THEN c.total ELSE 0 END) aadd, sum(CASE WHEN a.tipo = 'PADEL' THEN c.total ELSE 0 END) padel,
+                    sum(CASE WHEN a.tipo = 'CURSOS' THEN c.total ELSE 0 END) cursos, sum(CASE WHEN a.tipo = 'PT' THEN c.total ELSE 0 END) pt,
+                    sum(CASE WHEN a.tipo = 'FORMADOR' THEN c.total ELSE 0 END) formador, sum(CASE WHEN c.actividad_id = 0 THEN c.total ELSE 0 END) regularizacion
+                FROM horarios.cuadro_promedios_detalle c
+                INNER JOIN horarios.trabajador t ON (t.trabajador_id = c.trabajador_id)
+                LEFT JOIN horarios.actividad a ON (a.actividad_id = c.actividad_id)
+                WHERE to_char(c.fecha, 'MMYYYY') = @p0 AND t.centro_id " & Instalaciones & "
+                GROUP BY c.codigo_productor ORDER BY 2", FiltroFecha)
         End Function
 
+        ' Los trabajadores de CargarGridPactados con todas las horas pactadas: ninguna sesión de contrato
+        ' (TRABAJADOR1 en PLANIFICACION_SALA) del mes es de una actividad sin PRECIO_HORA positivo en
+        ' HORARIOS.TRABAJADOR_ACTIVIDAD.
         Public Function ColoreaGridPactados(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT c.codigo_productor FROM horarios.cuadro_promedios_detalle c
+                INNER JOIN horarios.trabajador t ON (t.trabajador_id = c.trabajador_id)
+                WHERE to_char(c.fecha, 'MMYYYY') = @p0 AND t.centro_id " & Instalaciones & "
+                  AND NOT EXISTS (SELECT 1 FROM horarios.planificacion_sala p
+                      LEFT JOIN horarios.trabajador_actividad ta ON (ta.trabajador_id = p.trabajador1_id AND ta.actividad_id = p.actividad_id)
+                      WHERE p.trabajador1_id = t.trabajador_id AND to_char(p.fecha, 'MMYYYY') = @p0 AND coalesce(ta.precio_hora, 0) <= 0)
+                GROUP BY c.codigo_productor ORDER BY 1", FiltroFecha)
         End Function
 
+        ' TRABAJADORES_DIAS_EFECTIVOS: los días trabajados del mes de cada trabajador de esas instalaciones.
         Public Function CargarDiasTrabajados(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT d.codigo_productor, max(t.nombre) nombre, count(DISTINCT date_trunc('day', d.fecha)) dias
+                FROM trabajadores_dias_efectivos d
+                INNER JOIN horarios.trabajador t ON (t.codigo_productor_a3 = d.codigo_productor)
+                WHERE to_char(d.fecha, 'MMYYYY') = @p0 AND t.centro_id " & Instalaciones & "
+                GROUP BY d.codigo_productor ORDER BY 2", FiltroFecha)
         End Function
 
+        ' HORARIOS.HORAS_NOCTURNIDAD_DETALLE: las horas nocturnas del mes, sumadas por trabajador.
         Public Function CargarHorasNocturnidad(ByVal Mes As String, ByVal Año As String, ByVal Instalaciones As String, ByVal Pass As String, ByVal Idioma As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT n.codigo_productor, sum(n.horas) horas FROM horarios.horas_nocturnidad_detalle n
+                INNER JOIN horarios.trabajador t ON (t.trabajador_id = n.trabajador_id)
+                WHERE to_char(n.fecha, 'MMYYYY') = @p0 AND t.centro_id " & Instalaciones & "
+                GROUP BY n.codigo_productor ORDER BY 1", Mes & Año)
         End Function
 
+        ' LIBRA.RH_TRABAJADOR_ALTA_BAJA: la última alta antes del mes de cada trabajador del centro, con su
+        ' primera baja del mes (la consulta strQueryLibra de CrearTablaAltaBajaContratos2).
         Public Function ObtenerAltas(ByVal FechaInicio As Date, ByVal FechaFin As Date, ByVal Centro As Integer, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT alta.codigo_trabajador, fecha_alta, (CASE WHEN fecha_baja < fecha_alta THEN NULL ELSE fecha_baja END) fecha_baja FROM
+                    (SELECT codigo_trabajador, max(fecha_validez) fecha_alta FROM libra.rh_trabajador_alta_baja WHERE tipo_fecha = 'A' AND fecha_validez < @p0 GROUP BY codigo_trabajador) alta
+                    LEFT JOIN (SELECT codigo_trabajador, min(fecha_validez) fecha_baja FROM libra.rh_trabajador_alta_baja WHERE tipo_fecha = 'B' AND fecha_validez >= @p0 AND fecha_validez <= @p1 GROUP BY codigo_trabajador) baja
+                    ON (alta.codigo_trabajador = baja.codigo_trabajador)
+                WHERE alta.codigo_trabajador IN (SELECT codigo_productor FROM horarios.trabajador WHERE centro_id = @p2)
+                ORDER BY alta.codigo_trabajador", FechaInicio, FechaFin, Centro)
         End Function
 
+        ' LIBRA.RH_TRABAJADOR_ALTA_BAJA: las últimas bajas del mes de los trabajadores del centro que aún no
+        ' están en HORARIOS.TRABAJADOR_CONTRATO_LIBRA.
         Public Function ObtenerBajas(ByVal FechaInicio As Date, ByVal FechaFin As Date, ByVal Centro As Integer, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente3)
+            Return BaseDatos.Tabla("SELECT baja.codigo_trabajador, fecha_baja FROM
+                    (SELECT codigo_trabajador, max(fecha_validez) fecha_baja FROM libra.rh_trabajador_alta_baja WHERE tipo_fecha = 'B' AND fecha_validez >= @p0 AND fecha_validez <= @p1 GROUP BY codigo_trabajador) baja
+                WHERE baja.codigo_trabajador IN (SELECT codigo_productor FROM horarios.trabajador WHERE centro_id = @p2)
+                  AND (baja.codigo_trabajador, fecha_baja) NOT IN (SELECT codigo_trabajador, fecha_baja FROM horarios.trabajador_contrato_libra WHERE fecha_baja IS NOT NULL)
+                ORDER BY baja.codigo_trabajador, fecha_baja", FechaInicio, FechaFin, Centro)
         End Function
 #End Region
 
