@@ -208,3 +208,51 @@ CREATE FUNCTION sidecu1.nvl(character varying, integer) RETURNS character varyin
     LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2::text) $$;
 CREATE FUNCTION sidecu1.nvl(timestamp, timestamp) RETURNS timestamp
     LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2) $$;
+
+-- Validar, Eliminar Propuesta y el detalle del Envío Único.
+CREATE TABLE horarios.horarios_validados (
+    codinstalacion integer,
+    fecha_inicio timestamp(0),
+    fecha_fin timestamp(0),
+    codigo_productor varchar(20),
+    codusuario integer,
+    horas numeric,
+    fecha_validacion timestamp(0) DEFAULT LOCALTIMESTAMP(0),
+    anulacion_validacion timestamp(0)
+);
+-- Números de propuesta (WebService1.ObtenerIdPropuesta).
+CREATE SEQUENCE sidecu1.seq_propuestas;
+CREATE TABLE libra.rh_cnt_cab (
+    codigo_proceso bigint,
+    codigo_fecha timestamp(0),
+    proceso_cnt varchar(2),
+    codigo_empresa varchar(10),
+    status varchar(2),
+    delegacion varchar(10),
+    dni varchar(20),
+    fecha_validez timestamp(0),
+    usuario_propuesta varchar(50),
+    fecha_propuesta timestamp(0),
+    subempresa varchar(10),
+    codigo_trabajador varchar(20)
+);
+CREATE TABLE libra.rh_cnt_trab_contrat_horas (
+    codigo_proceso bigint,
+    codigo_fecha timestamp(0),
+    codigo_empresa varchar(10),
+    dni varchar(20),
+    fecha_validez timestamp(0),
+    horas_jornada_comple numeric,
+    horas_contrato numeric,
+    porc_horas numeric,
+    devengo_horas varchar(1),
+    lunes varchar(1), martes varchar(1), miercoles varchar(1), jueves varchar(1),
+    viernes varchar(1), sabado varchar(1), domingo varchar(1),
+    horas_lunes numeric, horas_martes numeric, horas_miercoles numeric, horas_jueves numeric,
+    horas_viernes numeric, horas_sabado numeric, horas_domingo numeric,
+    tiempo_parcial varchar(1),
+    observaciones varchar(200),
+    usu_propuesta varchar(50),
+    fecha_propuesta timestamp(0),
+    status varchar(2)
+);

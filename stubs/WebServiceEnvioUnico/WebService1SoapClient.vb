@@ -6,7 +6,6 @@ Namespace WebServiceEnvioUnico
 
     Public Class WebService1SoapClient
 
-        Private Const Pendiente4 As String = "Pendiente: issue «Validar, Eliminar Propuesta and the Envío Único detail window»"
         Private Const Pendiente6 As String = "Pendiente: issue «Payroll files: Ficheros Nóminas, Gastos Desplazamiento Todos and Plus Festivo»"
 
 #Region "SQL del programa"
@@ -57,9 +56,11 @@ Namespace WebServiceEnvioUnico
             Return Dt.Rows.Cast(Of DataRow)().Select(Function(f) f(0).ToString()).ToArray()
         End Function
 
-        ' Perfil del usuario (USUARIOS.PERFIL).
+        ' USUARIOS: el perfil (PERFIL) del usuario; "0" si no tiene.
         Public Function ObtenerPerfilUsuario(ByVal CodUsuario As String, ByVal Pass As String) As String
-            Throw New NotImplementedException(Pendiente4)
+            Dim Dt As DataTable = BaseDatos.Tabla("SELECT perfil FROM usuarios WHERE codusuario = @p0", CInt(CodUsuario))
+            If Dt.Rows.Count = 0 OrElse IsDBNull(Dt.Rows(0)(0)) Then Return "0"
+            Return Dt.Rows(0)(0).ToString()
         End Function
 #End Region
 
@@ -79,7 +80,7 @@ Namespace WebServiceEnvioUnico
             Const Semanas As String = "(SELECT s::timestamp(0) lunes FROM generate_series(date_trunc('week', @p1::timestamp), date_trunc('week', @p1::timestamp + interval '1 month' - interval '1 day'), interval '7 days') s)"
             BaseDatos.Ejecutar("DELETE FROM horarios.trabajador_horas_semanales WHERE centro_id = @p0 AND fecha_inicio IN " & Semanas & ";
                 INSERT INTO horarios.trabajador_horas_semanales (codigo_productor, centro_id, fecha_inicio, fecha_fin, dias, horas_contrato, horas_int1, horas_int2, horas_int3, horas_extra)
-                SELECT codigo_productor, centro_id, lunes, lunes + interval '6 days', dias, h1 + vac, h2, h5, h6, h3 FROM (
+                SELECT codigo_productor, centro_id, lunes, lunes + interval '6 days', dias, trim_scale(round(h1 + vac, 2)), trim_scale(round(h2, 2)), trim_scale(round(h5, 2)), trim_scale(round(h6, 2)), trim_scale(round(h3, 2)) FROM (
                     SELECT t.codigo_productor::numeric codigo_productor, t.centro_id, s.lunes,
                         (SELECT count(*) FROM generate_series(s.lunes, s.lunes + interval '6 days', interval '1 day') d
                           WHERE EXISTS (SELECT 1 FROM horarios.trabajador_laboral tl WHERE tl.trabajador_id = t.trabajador_id AND d BETWEEN date_trunc('day', tl.fecha_inicio) AND tl.fecha_fin)) dias,
@@ -210,10 +211,16 @@ Namespace WebServiceEnvioUnico
 #End Region
 
 #Region "Propuestas"
+        ' El siguiente número de propuesta, de la secuencia SEQ_PROPUESTAS.
         Public Function ObtenerIdPropuesta(ByVal Pass As String) As Long
-            Throw New NotImplementedException(Pendiente4)
+            Return CLng(BaseDatos.Tabla("SELECT nextval('sidecu1.seq_propuestas')").Rows(0)(0))
         End Function
 
+        ' Guarda la propuesta de variación de contrato con un número nuevo de SEQ_PROPUESTAS: su cabecera
+        ' en LIBRA.RH_CNT_CAB y sus horas en LIBRA.RH_CNT_TRAB_CONTRAT_HORAS, con las columnas y valores con
+        ' que las escriben Trabajadores.InsertarTabla_RH_CNT_CAB e InsertarTabla_RH_CNT_TRAB_CONTRAT_HORAS_LIBRA
+        ' (proceso 04, estado 20, todos los días marcados). Los números llegan con coma decimal y las fechas
+        ' como dd/MM/yyyy. Devuelve el número de la propuesta.
         Public Function guardarDatosContratoVariacion(ByVal Instalacion As Integer, ByVal FechaInicioVariacion As Date, ByVal FechaFinVariacion As Date, ByVal Pass As String,
                                                       ByVal Empresa As String, ByVal Delegacion As String, ByVal Dni As String, ByVal FechaPagado As String,
                                                       ByVal UsuarioPropuesta As String, ByVal UsuarioFechaPropuesta As String, ByVal Subempresa As String, ByVal CodigoTrabajador As String,
@@ -221,7 +228,20 @@ Namespace WebServiceEnvioUnico
                                                       ByVal HorasLunes As String, ByVal HorasMartes As String, ByVal HorasMiercoles As String, ByVal HorasJueves As String,
                                                       ByVal HorasViernes As String, ByVal HorasSabado As String, ByVal HorasDomingo As String, ByVal Observaciones As String,
                                                       ByVal FechaInicioIncrementoSalarial As String, ByVal FechaFinIncrementoSalarial As String, ByVal TiempoParcial As Boolean) As Long
-            Throw New NotImplementedException(Pendiente4)
+            Dim Numero As Func(Of String, Decimal) = Function(Texto) Decimal.Parse(Texto.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
+            Dim Fecha As Func(Of String, Date) = Function(Texto) Date.ParseExact(Texto, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+            Dim Proceso As Long = ObtenerIdPropuesta(Pass)
+            BaseDatos.Ejecutar("INSERT INTO libra.rh_cnt_cab (codigo_proceso, codigo_fecha, proceso_cnt, codigo_empresa, status, delegacion, dni, fecha_validez, usuario_propuesta, fecha_propuesta, subempresa, codigo_trabajador)
+                VALUES (@p0, @p1, '04', @p2, '20', @p3, @p4, @p5, @p6, @p7, @p8, @p9)",
+                Proceso, Fecha(FechaPagado), Empresa, Delegacion, Dni, FechaInicioVariacion, UsuarioPropuesta, Fecha(UsuarioFechaPropuesta), Subempresa, CodigoTrabajador)
+            BaseDatos.Ejecutar("INSERT INTO libra.rh_cnt_trab_contrat_horas (codigo_proceso, codigo_fecha, codigo_empresa, dni, fecha_validez, horas_jornada_comple, horas_contrato, porc_horas, devengo_horas,
+                    lunes, martes, miercoles, jueves, viernes, sabado, domingo, horas_lunes, horas_martes, horas_miercoles, horas_jueves, horas_viernes, horas_sabado, horas_domingo,
+                    tiempo_parcial, observaciones, usu_propuesta, fecha_propuesta, status)
+                VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, 'N', 'S', 'S', 'S', 'S', 'S', 'S', 'S', @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17, @p18, '20')",
+                Proceso, Fecha(FechaPagado), Empresa, Dni, FechaInicioVariacion, Numero(HorasJornadaCompleta), Numero(HorasContrato), Numero(PorcHoras),
+                Numero(HorasLunes), Numero(HorasMartes), Numero(HorasMiercoles), Numero(HorasJueves), Numero(HorasViernes), Numero(HorasSabado), Numero(HorasDomingo),
+                If(TiempoParcial, "S", "N"), Observaciones, UsuarioPropuesta, Fecha(UsuarioFechaPropuesta))
+            Return Proceso
         End Function
 #End Region
 
