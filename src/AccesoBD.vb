@@ -12,7 +12,7 @@ Module AccesoBD
             Using (client)
                 System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                 Dim response As HttpResponseMessage
-                client.BaseAddress = New Uri("https://horarios-api.example:8094")
+                client.BaseAddress = New Uri(My.Settings.UrlApiHorarios)
                 client.DefaultRequestHeaders.Accept.Add(New System.Net.Http.Headers.MediaTypeWithQualityHeaderValue("application/json"))
                 client.DefaultRequestHeaders.Add("user-Agent", "YOUR_USER_AGENT_KEY")
                 If parametros = "" Then

@@ -256,3 +256,39 @@ CREATE TABLE libra.rh_cnt_trab_contrat_horas (
     fecha_propuesta timestamp(0),
     status varchar(2)
 );
+
+-- Ficheros de nóminas: las variables del mes que da la API «Horarios» (stubs/ApiHorarios) y los gastos
+-- de desplazamiento.
+CREATE TABLE horarios.variables_mes (
+    mes varchar(6),
+    empresa integer,
+    centro_id integer,
+    centro varchar(50),
+    codigo_productor_a3 varchar(20),
+    nombre varchar(100),
+    plus_transporte integer NOT NULL DEFAULT 0,
+    nocturnidad numeric NOT NULL DEFAULT 0,
+    horas_extra_normales numeric NOT NULL DEFAULT 0,
+    horas_extra_festivas numeric NOT NULL DEFAULT 0,
+    aadd numeric NOT NULL DEFAULT 0,
+    aadd_10 numeric NOT NULL DEFAULT 0,
+    padel numeric NOT NULL DEFAULT 0,
+    padel_10 numeric NOT NULL DEFAULT 0,
+    pt numeric NOT NULL DEFAULT 0,
+    cursos numeric NOT NULL DEFAULT 0,
+    formador numeric NOT NULL DEFAULT 0,
+    plus_festivo numeric NOT NULL DEFAULT 0,
+    horas_extra_formador numeric NOT NULL DEFAULT 0
+);
+CREATE TABLE sidecu1.gastos_desplazamiento (
+    fecha timestamp(0),
+    codinstalacion integer,
+    codigotrabajador varchar(20),
+    dieta_completa numeric NOT NULL DEFAULT 0,
+    media_dieta numeric NOT NULL DEFAULT 0,
+    kilometros numeric NOT NULL DEFAULT 0,
+    parking numeric NOT NULL DEFAULT 0,
+    bustaxi numeric NOT NULL DEFAULT 0,
+    combustible numeric NOT NULL DEFAULT 0,
+    peaje numeric NOT NULL DEFAULT 0
+);

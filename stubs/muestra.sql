@@ -94,3 +94,16 @@ INSERT INTO trabajadores_envio_unico (fecha, codigo_trabajador, fecha_inicio, ho
     FROM mes, trabajador t, trabajador_laboral tl,
          (VALUES (101, 30, 76.92), (102, 39, 100), (201, 25, 64.1), (202, 39, 100)) x(id, horas, porc)
     WHERE t.trabajador_id = x.id AND tl.trabajador_id = x.id;
+
+-- Variables del mes (API «Horarios») y gastos de desplazamiento; 1003 solo tiene gastos.
+INSERT INTO variables_mes (mes, empresa, centro_id, centro, codigo_productor_a3, nombre, plus_transporte, nocturnidad, horas_extra_normales, horas_extra_festivas, aadd, padel, plus_festivo, horas_extra_formador)
+    SELECT to_char(mes.m0, 'MMYYYY'), e.codempresa, t.centro_id, i.alias, t.codigo_productor_a3, t.nombre, x.transporte, x.noct, x.extra, x.festiva, x.aadd, x.padel, x.festivo, x.formador
+    FROM mes, trabajador t, instalaciones i, empresas e,
+         (VALUES (101, 20, 4.5, 0, 0, 6, 0, 8, 1.5), (102, 20, 4, 4, 4, 0, 0, 0, 0), (201, 15, 1, 0, 0, 0, 0, 0, 0))
+         x(id, transporte, noct, extra, festiva, aadd, padel, festivo, formador)
+    WHERE t.trabajador_id = x.id AND i.codinstalacion = t.centro_id AND e.codinstalacion = t.centro_id;
+INSERT INTO gastos_desplazamiento (fecha, codinstalacion, codigotrabajador, dieta_completa, media_dieta, kilometros, parking, bustaxi, combustible, peaje)
+    SELECT mes.m0 + d, c, cod, dc, md, km, pk, bt, co, pe FROM mes,
+        (VALUES (interval '3 days', 5, '1001', 25, 0, 40, 0, 0, 0, 0), (interval '10 days', 5, '1001', 0, 12.5, 20, 0, 0, 0, 3.2),
+                (interval '4 days', 5, '1003', 0, 0, 0, 6, 8.5, 0, 0), (interval '5 days', 20, '2002', 0, 0, 0, 5, 0, 30, 0))
+        x(d, c, cod, dc, md, km, pk, bt, co, pe);

@@ -8,6 +8,8 @@ Public Module Entorno
     Public Const Puerto As Integer = 55433
     Public ReadOnly CarpetaBD As String = "/tmp/enviounico-pruebas-bd"
     Public ReadOnly Cadena As String = "Host=127.0.0.1;Port=" & Puerto & ";Username=postgres;Database=enviounico"
+    ' test.sh arranca aquí el sustituto de la API «Horarios» de las pruebas.
+    Public Const UrlApi As String = "http://127.0.0.1:55481"
 
     Public Function Raiz() As String
         Dim Dir As String = Path.GetDirectoryName(GetType(Entorno).Assembly.Location)
@@ -20,6 +22,8 @@ Public Module Entorno
     ' Arranca (la primera vez) el PostgreSQL de las pruebas y carga de nuevo el esquema y la muestra.
     Public Sub ReiniciarBD(Optional ConMuestra As Boolean = True)
         Environment.SetEnvironmentVariable("ENVIOUNICO_BD", Cadena)
+        Dim Ajustes = GetType(frmLogin).Assembly.GetType("EnvioUnico.My.MySettings")
+        CType(Ajustes.GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)("UrlApiHorarios") = UrlApi
         Dim Info As New ProcessStartInfo("bash", String.Format("""{0}"" {1} {2} {3}", Path.Combine(Raiz(), "stubs", "bd.sh"), Puerto, CarpetaBD, If(ConMuestra, "", "sin-muestra"))) With {.UseShellExecute = False, .RedirectStandardError = True}
         Using P = Process.Start(Info)
             Dim Err As String = P.StandardError.ReadToEnd()

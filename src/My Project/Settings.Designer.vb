@@ -40,6 +40,15 @@ Namespace My
                 Return CType(Me("Password"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:55480")>
+        Public ReadOnly Property UrlApiHorarios() As String
+            Get
+                Return CType(Me("UrlApiHorarios"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -6,7 +6,6 @@ Namespace WebServiceEnvioUnico
 
     Public Class WebService1SoapClient
 
-        Private Const Pendiente6 As String = "Pendiente: issue «Payroll files: Ficheros Nóminas, Gastos Desplazamiento Todos and Plus Festivo»"
 
 #Region "SQL del programa"
         ' Ejecuta una consulta del programa y devuelve sus filas.
@@ -246,16 +245,41 @@ Namespace WebServiceEnvioUnico
 #End Region
 
 #Region "Ficheros de nóminas"
+        ' GASTOS_DESPLAZAMIENTO, INSTALACIONES y EMPRESAS (la de EU = 1): los gastos de desplazamiento del
+        ' mes sumados por instalación y trabajador, con su nombre de HORARIOS.TRABAJADOR.
+        Private Shared Function GastosDesplazamiento(ByVal FiltroFecha As String, ByVal FiltroInstalaciones As String) As DataTable
+            Return BaseDatos.Tabla("SELECT i.alias centro, e.codempresa empresa, g.codigotrabajador,
+                    (SELECT max(t.nombre) FROM horarios.trabajador t WHERE t.codigo_productor_a3 = g.codigotrabajador) nombre,
+                    sum(g.dieta_completa) dieta_completa, sum(g.media_dieta) media_dieta, sum(g.kilometros) kilometros, sum(g.parking) parking,
+                    sum(g.bustaxi) bustaxi, sum(g.combustible) combustible, sum(g.peaje) peaje
+                FROM gastos_desplazamiento g
+                INNER JOIN instalaciones i ON (i.codinstalacion = g.codinstalacion)
+                LEFT JOIN empresas e ON (e.codinstalacion = g.codinstalacion AND e.eu = 1)
+                WHERE to_char(g.fecha, 'MMYYYY') = @p0 " & FiltroInstalaciones & "
+                GROUP BY i.alias, e.codempresa, g.codigotrabajador ORDER BY 1, 3", FiltroFecha)
+        End Function
+
         Public Function CargarGastosDesplazamiento(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente6)
+            Return GastosDesplazamiento(FiltroFecha, "AND g.codinstalacion " & Instalaciones)
         End Function
 
+        ' Los de todas las instalaciones.
         Public Function CargarGastosDesplazamientoTodos(ByVal FiltroFecha As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente6)
+            Return GastosDesplazamiento(FiltroFecha, "")
         End Function
 
+        ' TRABAJADORES_PRECIOS_PACTADOS: el plus festivo (CH03) del mes sumado por trabajador, de los
+        ' trabajadores con contrato en esas instalaciones que sigue en el mes, como lo suma
+        ' Trabajadores.CargarGridFestivos.
         Public Function CargarPlusFestivo(ByVal FiltroFecha As String, ByVal Instalaciones As String, ByVal Pass As String) As DataTable
-            Throw New NotImplementedException(Pendiente6)
+            Return BaseDatos.Tabla("SELECT i.alias centro, p.codigo_trabajador codigo_productor_a3, max(t.nombre) nombre, sum(p.importe) plus_festivo
+                FROM trabajadores_precios_pactados p
+                INNER JOIN horarios.trabajador t ON (t.codigo_productor_a3 = p.codigo_trabajador)
+                INNER JOIN instalaciones i ON (i.codinstalacion = t.centro_id)
+                WHERE to_char(p.fecha, 'MMYYYY') = @p0 AND p.concepto_libra = 'CH03' AND p.codigo_trabajador <> '0'
+                  AND p.codigo_trabajador IN (SELECT codigo_productor FROM horarios.trabajador_laboral
+                      WHERE centro_id " & Instalaciones & " AND codigo_productor IS NOT NULL AND date_trunc('day', fecha_fin) >= @p1)
+                GROUP BY i.alias, p.codigo_trabajador ORDER BY 2", FiltroFecha, PrimerDia(FiltroFecha))
         End Function
 #End Region
 
