@@ -76,7 +76,10 @@ Namespace WebServiceEnvioUnico
         ' de vacaciones), 2, 5 y 6 las tres interinidades, 3 las horas extra. DIAS: días de la semana con
         ' contrato.
         Public Sub ActualizarDelGestorHorarios(ByVal Mes As String, ByVal Año As String, ByVal Instalacion As Integer, ByVal CodUsuario As Integer, ByVal Pass As String)
-            Const Semanas As String = "(SELECT s::timestamp(0) lunes FROM generate_series(date_trunc('week', @p1::timestamp), date_trunc('week', @p1::timestamp + interval '1 month' - interval '1 day'), interval '7 days') s)"
+            ' Las semanas del mes, como las toma el programa: del lunes de la primera al domingo de la última.
+            Dim Inicio, Fin As Date
+            Funciones.ObtenerRangoSemanal(Mes & Año, Inicio, Fin)
+            Const Semanas As String = "(SELECT s::timestamp(0) lunes FROM generate_series(@p1::timestamp, @p2::timestamp, interval '7 days') s)"
             BaseDatos.Ejecutar("DELETE FROM horarios.trabajador_horas_semanales WHERE centro_id = @p0 AND fecha_inicio IN " & Semanas & ";
                 INSERT INTO horarios.trabajador_horas_semanales (codigo_productor, centro_id, fecha_inicio, fecha_fin, dias, horas_contrato, horas_int1, horas_int2, horas_int3, horas_extra)
                 SELECT codigo_productor, centro_id, lunes, lunes + interval '6 days', dias, trim_scale(round(h1 + vac, 2)), trim_scale(round(h2, 2)), trim_scale(round(h5, 2)), trim_scale(round(h6, 2)), trim_scale(round(h3, 2)) FROM (
@@ -96,7 +99,7 @@ Namespace WebServiceEnvioUnico
                          AND NOT EXISTS (SELECT 1 FROM horarios.promedio_vacaciones v WHERE v.codigo_productor = t.codigo_productor AND v.fecha = date_trunc('day', p.fecha))
                     WHERE t.centro_id = @p0 AND t.codigo_productor <> '0' AND t.nombre NOT LIKE 'Sin Trabajador'
                     GROUP BY t.trabajador_id, t.codigo_productor, t.centro_id, s.lunes) x
-                WHERE dias > 0 OR h1 + h2 + h3 + h5 + h6 + vac > 0", Instalacion, New Date(CInt(Año), CInt(Mes), 1))
+                WHERE dias > 0 OR h1 + h2 + h3 + h5 + h6 + vac > 0", Instalacion, Inicio, Fin)
         End Sub
 
         ' HORARIOS.TRABAJADOR_VACACION: las vacaciones que empiezan o acaban en el mes, de los trabajadores
