@@ -29,8 +29,9 @@ Module AccesoBD
                 Return salida
             End Using
 
-        Catch ex As System.Net.WebException
-            Return ex.ToString + " - " + ex.InnerException.Source
+        Catch ex As Exception
+            MessageBox.Show("Error: " & ex.GetBaseException().Message)
+            Return ""
         End Try
 
     End Function
@@ -608,7 +609,7 @@ l0:
         If IsNothing(dt) Then
             Return "01/01/1900"
         Else
-            If dt.Rows.Count > 0 Then
+            If dt.Rows.Count > 0 AndAlso Not IsDBNull(dt.Rows(0)("FECHA_ALTA")) Then
                 Return dt.Rows(0)("FECHA_ALTA")
             Else
                 Return "01/01/1900"
@@ -914,7 +915,7 @@ l0:
         'Ahora, para que se cojan todos los días, tengo que borrar y volver a 
         'insertar todas las vacaciones. Igual hay que hacerlo con incapacidades y maternidades
 
-        SqlDelete = "DELETE HORARIOS.TRABAJADOR_VACACION_DETALLE WHERE FECHA>=TO_DATE('01" & FiltroFecha & "','DDMMYYYY') AND
+        SqlDelete = "DELETE HORARIOS.TRABAJADOR_VACACION_DETALLE WHERE TO_CHAR(FECHA,'MMYYYY')='" & FiltroFecha & "' AND
                   TRABAJADOR_ID IN (SELECT TRABAJADOR_ID FROM HORARIOS.TRABAJADOR WHERE CENTRO_ID " & Instalaciones & ")"
         ws.InsercionUpdate(SqlDelete, My.Settings.Password)
         Dt = ws.ObtenerTabla(Sql, My.Settings.Password)
@@ -944,7 +945,7 @@ l0:
                 FechaAux = DateAdd(DateInterval.Day, 1, FechaAux)
 
                 Sql3 = "MERGE INTO HORARIOS.TRABAJADOR_VACACION_DETALLE  H1
-                          USING (SELECT * FROM HORARIOS.TRABAJADOR_VACACION_DETALLE WHERE TRABAJADOR_ID =" & Dt.Rows(C)("TRABAJADOR_ID") & " AND FECHA = " & ObtenerFechaOracle(FechaAux) & ") H2
+                          USING (SELECT " & Dt.Rows(C)("TRABAJADOR_ID") & " TRABAJADOR_ID, " & ObtenerFechaOracle(FechaAux) & " FECHA FROM DUAL) H2
                           ON (H1.TRABAJADOR_ID = H2.TRABAJADOR_ID AND H1.FECHA=H2.FECHA)
                           WHEN NOT MATCHED THEN
                              INSERT (TRABAJADOR_ID,FECHA) VALUES (" & Dt.Rows(C)("TRABAJADOR_ID") & "," & ObtenerFechaOracle(FechaAux) & ") "
@@ -1151,6 +1152,8 @@ l0:
         Dim parametros As String = FiltroFecha & "/" & Empresa & "/" & Instalaciones
         Dim response As String = enviarComandoGet("api/Horarios/GetVariablesInstalaciones/", parametros, "User-Agent")
         HorariosVariables = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of HorariosVariables_DTO))(response)
+        ' The API did not answer: enviarComandoGet has shown the error and no file is written.
+        If HorariosVariables Is Nothing Then Exit Sub
 
         str.AppendLine("CENTRO;CODIGO_PRODUCTOR_A3;NOMBRE;FECHA;182 - PLUS TRANSPORTE (Unidades);16 - NOCTURNIDAD (Unidades);188 - HORAS EXTRAS NORMALES (Unidades);209 - HORAS EXTRA FESTIVA (Unidades);47 - PLUS AADD (Unidades);51 - PLUS AADD 10 (Unidades);48 - PLUS PADEL (Unidades);50 - PLUS PADEL 10 (Unidades);49 - PLUS PT (Unidades);46 - PLUS CURSOS (Unidades);208 - PLUS FESTIVOS (Unidades);187 - HORA EXTRA FORMACIÓN (Unidades);52 - FORMACION (Unidades);91 - INCENTIVOS (Importe)")
         For c = 0 To HorariosVariables.Count - 1
@@ -1206,6 +1209,8 @@ l0:
         Dim parametros As String = FiltroFecha & "/" & Empresa & "/" & Instalaciones
         Dim response As String = enviarComandoGet("api/Horarios/GetVariablesInstalaciones/", parametros, "User-Agent")
         HorariosVariables = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of HorariosVariables_DTO))(response)
+        ' The API did not answer: enviarComandoGet has shown the error and no file is written.
+        If HorariosVariables Is Nothing Then Exit Sub
 
         Dim dtGastosDesplazamiento As DataTable = ws.CargarGastosDesplazamiento(FiltroFecha, Instalaciones, My.Settings.Password)
 

@@ -78,13 +78,13 @@ Public Class DetalleTrabajador
                 If Horas <> dt.Rows(i)("HORAS") Then
                     Valida = False
                     [Error] = True
-                    Funciones.ErrorValidacionHorarioBD(CodInstalacion, CodProductor, dt.Rows(i)("FECHA_INICIO"), dt.Rows(i)("FECHA_FIN"))
+                    Funciones.ErrorValidacionHorarioBD(dt.Rows(i)("CODINSTALACION"), CodProductor, dt.Rows(i)("FECHA_INICIO"), dt.Rows(i)("FECHA_FIN"))
                 End If
 
             End If
 
 
-            xLinea = New String() {CodInstalacion, CodProductor, dt.Rows(i)("CENTRO"), dt.Rows(i)("FECHA_INICIO"), dt.Rows(i)("FECHA_FIN"), dt.Rows(i)("HORAS").ToString, dt.Rows(i)("HORAS_EXTRA").ToString, Valida, CadValidacion, CadValidador, Valida}
+            xLinea = New String() {dt.Rows(i)("CODINSTALACION"), CodProductor, dt.Rows(i)("CENTRO"), dt.Rows(i)("FECHA_INICIO"), dt.Rows(i)("FECHA_FIN"), dt.Rows(i)("HORAS").ToString, dt.Rows(i)("HORAS_EXTRA").ToString, Valida, CadValidacion, CadValidador, Valida}
 
             Grid_Datos.Rows.Add(xLinea)
             If [Error] Then Grid_Datos.Rows(i).DefaultCellStyle.BackColor = Color.Red

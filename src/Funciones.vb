@@ -157,7 +157,7 @@ Module Funciones
         End If
         If NumeroDiasSemana = 7 Then
             ObtenerHorasFiniquito = HorasContrato
-        ElseIf Not DateDiff(DateInterval.Day, FechaFinContrato, FechaInicioContrato) > 7 Then
+        ElseIf Not DateDiff(DateInterval.Day, FechaInicioContrato, FechaFinContrato) > 7 Then
             ObtenerHorasFiniquito = HorasContrato / NumeroDiasSemana * 4.75
             If ObtenerHorasFiniquito <= HorasContrato Then
                 ObtenerHorasFiniquito = HorasContrato
@@ -248,6 +248,7 @@ Module Funciones
                         StartDate <  CAST('" & FechaEnvioUnico.ToString("yyyy-MM-dd") & "'AS datetime) AND
                         (EndDate IS NULL OR ENDDATE > CAST('" & FechaEnvioUnico.AddDays(-1).ToString("yyyy-MM-dd") & "'AS datetime))
                     ORDER BY STARTDATE DESC"
+        rdo = obj.DevolverString(Sql, My.Settings.Password)
 
         Select Case rdo
             Case 0

@@ -25,7 +25,7 @@ Module FuncionesAux
         New System.Net.NetworkCredential("Correo remitente", "Contraseña del correo remitente")
         cliente.Port = 25 'Puerto remoto
         cliente.Host = "203.0.113.10" 'Servidor SMTP
-        cliente.EnableSsl = False
+        cliente.EnableSsl = True
         cliente.Send(mail)
     End Sub
 

@@ -192,16 +192,16 @@ Module PreciosPactados
 
             ' The query returns the hours as text with a comma decimal, or 0 when no planning row
             ' matches.
-            numTotalHorasAño = CLng(ws.DevolverString(sql, My.Settings.Password))
+            numTotalHorasAño = CDbl(ws.DevolverString(sql, My.Settings.Password))
 
 
             'ESTO ES EL CALCULO DE LOS DIAS ENTRE LAS FECHAS PARA PODER CALCULAR LAS HORAS REALES QUE HA HECHO EL CHICO TRABAJANDO
             NumDiasCahtetos = DateDiff("D", fechaInicioCalculo, arrTrabajadorVacaciones(p).fechaInicioVacacion)
 
-            If NumDiasCahtetos <> 0 Then
+            If NumDiasCahtetos <> 0 And Not arrTrabajadorVacaciones(p).esFechaInicioCalculoNula Then
                 ' The hours from the days before the vacation are averaged and scaled to a week.
-                ' Example: 120 hours over 60 days gives 120 / 60 * 7 = 14. With zero days the
-                ' value stays 0 instead of dividing by zero.
+                ' Example: 120 hours over 60 days gives 120 / 60 * 7 = 14. With zero days, or no
+                ' calculation start date, the value stays 0.
                 promedioTrabajoAñoCompleto = numTotalHorasAño / NumDiasCahtetos * 7
             End If
 
@@ -306,7 +306,7 @@ Module PreciosPactados
 
 #Region "Consultas"
         'Se obtiene el ultimo periodo entre la fecha de un contrato o una vacación. 
-        cmdSql = " Select CENTRO_ID, TRABAJADOR_ID, CODIGO_PRODUCTOR, ULTIMA_VACACION,ULTIMO_CONTRATO, FECHA_VACACION, (Case When ULTIMA_VACACION < ULTIMO_CONTRATO Then  ULTIMO_CONTRATO Else ULTIMA_VACACION   End) FECHA_INICIO_CALCULO, FECHA_FIN_CALCULO
+        cmdSql = " Select CENTRO_ID, TRABAJADOR_ID, CODIGO_PRODUCTOR, ULTIMA_VACACION,ULTIMO_CONTRATO, FECHA_VACACION, (Case When ULTIMA_VACACION IS NULL OR ULTIMA_VACACION < ULTIMO_CONTRATO Then  ULTIMO_CONTRATO Else ULTIMA_VACACION   End) FECHA_INICIO_CALCULO, FECHA_FIN_CALCULO
         FROM(
             Select T.CENTRO_ID, T.TRABAJADOR_ID, T.CODIGO_PRODUCTOR, 
                    (Select MAX(trunc(V1.FECHA_FIN) + 1) FROM TRABAJADOR_VACACION@HORARIOS V1 WHERE V1.TRABAJADOR_ID = T.TRABAJADOR_ID And TRUNC(V1.FECHA_INICIO) < " & SQLValorDate(fechaInicio) & " AND TRUNC(V1.FECHA_INICIO) < " & SQLValorDate(fechaInicio) & ") ULTIMA_VACACION,

@@ -286,16 +286,15 @@ Partial Public Class Trabajadores
         Dim NumDatos As Integer
         NumDatos = DtDatos.Rows.Count - 1
         For iLen = 0 To NumDatos
-            CodTrabajador = DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR")
+            CodTrabajador = DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString
             FechaInicioOriginal = DtDatos.Rows(iLen).Item("FECHA_ALTA")
             UltimoDiaMes = DtDatos.Rows(iLen).Item("FECHA_BAJA")
 
             HorasContrato = ObtenerHorasContrato(DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString, HorasJC, UltimoDiaMes)
 
             PorcentajeJC = 0
-            ' Workers starting after the end of the selected month get no row. That month end is
-            ' taken with the current year.
-            If FechaInicioOriginal > ObtenerFinDeMes(ObtenerMesCombo, Year(Now)) Then
+            ' Workers starting after the end of the selected month get no row.
+            If FechaInicioOriginal > ObtenerFinDeMes(ObtenerMesCombo, ObtenerAnhoCombo) Then
             Else
 
 
@@ -403,8 +402,8 @@ Partial Public Class Trabajadores
     End Function
 
     Private Function ObtenerAnhoCombo() As String
-        ' The current year is always used. FechaMes is the month followed by the four-digit year.
-        Return Year(Now)
+        ' The year chosen in the combo. FechaMes is the month followed by the four-digit year.
+        Return cbo_Anho.Text
     End Function
 
     Private Sub ColoreaGrid()
@@ -417,7 +416,7 @@ Partial Public Class Trabajadores
             ' Rows with a proposal number are green. Other rows go red when the proposed hours
             ' differ from the percentage, unless a nonzero ERTE percentage equals REDUC. Yellow
             ' for "Anterior" is applied last and overrides red.
-            If Grid_Datos.Rows(Iteraccion).Cells("NUMPROPUESTA").Value <> 0 Then
+            If Val(Grid_Datos.Rows(Iteraccion).Cells("NUMPROPUESTA").Value) <> 0 Then
                 Grid_Datos.Rows(Iteraccion).DefaultCellStyle.BackColor = Color.Green
             Else
                 If CDbl(Grid_Datos.Rows(Iteraccion).Cells("HORAS").Value) <> CDbl(Grid_Datos.Rows(Iteraccion).Cells("PORCENTAJE").Value) Then

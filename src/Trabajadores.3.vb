@@ -11,11 +11,11 @@ Partial Public Class Trabajadores
 
         For f As Integer = 0 To Grid_Datos.Rows.Count - 1
             If Grid_Datos.Rows(f).Cells.Item("ENVIAR").Value Then
-                If Grid_Datos.Rows(f).Cells.Item("NUMPROPUESTA").Value = "0" Then
-                    FechaInicio = "01/" & ObtenerMesCombo() & "/" & Year(Now)
+                If Val(Grid_Datos.Rows(f).Cells.Item("NUMPROPUESTA").Value) = 0 Then
+                    FechaInicio = "01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo()
                     NumPropuesta = 1
                     FechaFin = CDate(Grid_Datos.Rows(f).Cells.Item("FECHA_INICIO").Value)
-                    ActualizaDatosPropuestaEnvioUnico(Grid_Datos.Rows(f).Cells.Item("CODIGO_PRODUCTOR").Value, NumPropuesta, ObtenerMesCombo() & Format(Year(Now), "0000"), Grid_Datos.Rows(f).Cells.Item("COMPARATIVA").Value, Grid_Datos.Rows(f).Cells.Item("FECHA_BAJA").Value, FechaInicio, FechaFin)
+                    ActualizaDatosPropuestaEnvioUnico(Grid_Datos.Rows(f).Cells.Item("CODIGO_PRODUCTOR").Value, NumPropuesta, ObtenerMesCombo() & ObtenerAnhoCombo(), Grid_Datos.Rows(f).Cells.Item("COMPARATIVA").Value, Grid_Datos.Rows(f).Cells.Item("FECHA_BAJA").Value, FechaInicio, FechaFin)
                     Grid_Datos.Rows(f).Cells.Item("NUMPROPUESTA").Value = NumPropuesta
                     TotalEnviados = TotalEnviados + 1
                 End If
@@ -49,10 +49,10 @@ Partial Public Class Trabajadores
         If idTrabajador <> -1 Then
             cabecera.Codigo_fecha = FechaPropuesta
             GuardarDatos_Rh_Cnt_Cab(cabecera, contrato_horas, idTrabajador, CodProductor, Horas, DNI)
-            guardarDatosContratoVariacion(idDocumento, cabecera, contrato_horas, cabecera.Codigo_fecha, cabecera.Codigo_fecha, CodigoProcesoExito, True)
+            If Not guardarDatosContratoVariacion(idDocumento, cabecera, contrato_horas, cabecera.Codigo_fecha, cabecera.Codigo_fecha, CodigoProcesoExito, True) Then Return 0
         Else
             MsgBox("Error al buscar el Codigo productor:" & CodProductor & " en el centro:" & cbo_Instalacion.Text, MsgBoxStyle.Critical, "Enviar Variacion")
-            Stop
+            Return 0
         End If
 
         Return CodigoProcesoExito

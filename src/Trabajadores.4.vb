@@ -156,34 +156,40 @@ Partial Public Class Trabajadores
     End Sub
 
     Private Sub cmd_DetallePrecioPactado_Click(sender As Object, e As EventArgs) Handles cmd_DetallePrecioPactado.Click
+        If grid_PreciosPactados.CurrentRow Is Nothing Then Exit Sub
         Dim FrmDetallePactos As New frmDetallePactados
 
         FrmDetallePactos.EstablecerCodProductor(grid_PreciosPactados.CurrentRow.Cells(0).Value)
         FrmDetallePactos.EstablecerMes(FiltroFecha)
         FrmDetallePactos.ShowDialog()
+        FrmDetallePactos.Dispose()
 
         FrmDetallePactos = Nothing
 
     End Sub
 
     Private Sub cmd_VerDetalleDiasTrabajados_Click(sender As Object, e As EventArgs) Handles cmd_VerDetalleDiasTrabajados.Click
+        If grid_DiasTrabajados.CurrentRow Is Nothing Then Exit Sub
         Dim FrmDiasTrabajados As New DetalleDiasTrabajados
 
         FrmDiasTrabajados.EstablecerCodProductor(grid_DiasTrabajados.CurrentRow.Cells(0).Value)
         FrmDiasTrabajados.EstablecerMes(FiltroFecha)
         FrmDiasTrabajados.ShowDialog()
+        FrmDiasTrabajados.Dispose()
 
         FrmDiasTrabajados = Nothing
 
     End Sub
 
     Private Sub cmd_VerDetalleEnvioUnico_Click(sender As Object, e As EventArgs) Handles cmd_VerDetalleEnvioUnico.Click
+        If Grid_Datos.CurrentRow Is Nothing Then Exit Sub
         Dim FrmDetalle As New DetalleTrabajador
 
         FrmDetalle.EstablecerInstalacion(Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text))
 
         FrmDetalle.EstablecerTrabajador(Grid_Datos.CurrentRow.Cells(0).Value, Grid_Datos.CurrentRow.Cells(1).Value, FiltroFecha, Grid_Datos.CurrentRow.Cells("CAMBIO_MES_ANTERIOR").Value)
         FrmDetalle.ShowDialog()
+        FrmDetalle.Dispose()
 
 
     End Sub
@@ -279,19 +285,22 @@ Partial Public Class Trabajadores
 
                     If FechaAlta > DtBajas.Rows(ContBajas).Item("FECHA_BAJA") Then
 
-                        If DtBajas.Rows.Count > ContBajas Then
+                        If DtBajas.Rows.Count > ContBajas + 1 Then
                             If CodTrabajador = DtBajas.Rows(ContBajas + 1).Item("CODIGO_TRABAJADOR") Then
+                                ContBajas = ContBajas + 1
                                 FechaInicioBaja = Funciones.ObtenerFechaOracle(DtBajas.Rows(ContBajas).Item("FECHA_BAJA"))
                             Else
                                 FechaInicioBaja = "NULL"
                             End If
+                        Else
+                            FechaInicioBaja = "NULL"
                         End If
                     End If
+
+                    ContBajas = ContBajas + 1
                 Else
                     FechaInicioBaja = "NULL"
                 End If
-
-                ContBajas = ContBajas + 1
 
             Else
                 FechaInicioBaja = "NULL"
@@ -350,12 +359,14 @@ Partial Public Class Trabajadores
                   OR F_FIN IS NULL ) 
                   AND SITUACION IN ('ERF','ERI')
                GROUP BY I.TRABAJADOR)"
+        WebService.InsercionUpdate(Query, My.Settings.Password)
 
         Query = "INSERT INTO HORARIOS.TRABAJADOR_CONTRATO_LIBRA (CODIGO_TRABAJADOR,FECHA_ALTA) 
                  SELECT I.TRABAJADOR, I.F_FIN + 1 FROM LIBRA.RH_INCIDENCIAS_LG I
                  WHERE           
                   F_INICIO <= TO_DATE('" & FechaFin.ToString("dd/MM/yyyy") & "','DD/MM/YYYY') AND F_FIN >= TO_DATE('" & FechaInicio.ToString("dd/MM/yyyy") & "','DD/MM/YYYY') 
                    AND SITUACION IN ('ERF','ERI')"
+        WebService.InsercionUpdate(Query, My.Settings.Password)
 
 
         Query = "UPDATE HORARIOS.TRABAJADOR_CONTRATO_LIBRA TC SET FECHA_BAJA = (SELECT MAX(FECHA_CIERRE_EU) FROM INSTALACIONES WHERE CODINSTALACION=" & Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text) & ")
@@ -401,10 +412,10 @@ Partial Public Class Trabajadores
 
             If Grid_Datos.Rows(I).Cells("ENVIAR").Value Then
 
-                If Grid_Datos.Rows(I).Cells("NUMPROPUESTA").Value <> 0 Then
+                If Val(Grid_Datos.Rows(I).Cells("NUMPROPUESTA").Value) <> 0 Then
 
                     ''Recalculamos la fecha del mes seleccionado
-                    FechaMesAnterior = "01/" & ObtenerMesCombo() & "/" & Format(Year(Now()), "0000")
+                    FechaMesAnterior = "01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo()
 
                     ''La fecha a partir de la que eliminamos corresponde a la menor de las dos fechas (La correcta)
                     FechaInicio = Grid_Datos.Rows(I).Cells("FECHA_INICIO").Value
@@ -420,12 +431,12 @@ Partial Public Class Trabajadores
             End If
         Next
 
-        MsgBox(ContPropuestas & " propuestas eliminadas correctamente", MsgBoxStyle.OkCancel)
+        MsgBox(ContPropuestas & " propuestas eliminadas correctamente", MsgBoxStyle.Information)
 
     End Sub
 
     Private Sub cmd_VerDetalleHNocturnidad_Click(sender As Object, e As EventArgs) Handles cmd_VerDetalleHNocturnidad.Click
-
+        If Grid_Nocturnidad.CurrentRow Is Nothing Then Exit Sub
         Dim frmDetallecargo As New frmDetalleHorasNoct
         Dim Año As String
         Dim Mes As String

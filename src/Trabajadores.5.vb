@@ -136,13 +136,15 @@ Partial Public Class Trabajadores
     End Sub
 
     Private Sub Cmd_DetalleHorasExtra_Click(sender As Object, e As EventArgs) Handles cmd_DetalleHorasExtra.Click
+        If Grid_Extra.CurrentRow Is Nothing Then Exit Sub
         Dim Detalle As DetalleHorasExtra = New DetalleHorasExtra
         Dim FechaJC As String = ObtenerMesCombo() & ObtenerAnhoCombo()
 
-        ' Needs a selected row in Grid_Extra; column 0 holds the worker code.
+        ' Column 0 of the selected row in Grid_Extra holds the worker code.
         Detalle.EstablecerCodProductor(CStr(Grid_Extra.CurrentRow.Cells(0).Value))
         Detalle.EstablecerMes(FechaJC)
         Detalle.ShowDialog()
+        Detalle.Dispose()
         Detalle = Nothing
 
     End Sub
@@ -598,6 +600,8 @@ Partial Public Class Trabajadores
         ' This local hides the class field and receives installation names, not a code.
         Dim CodInstalacion As String
 
+        ' Sets the class field that later file names read.
+        FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
         For Each fila As DataGridViewRow In grid_PreciosPactados.Rows
 
 
@@ -615,9 +619,6 @@ Partial Public Class Trabajadores
             If fila.DefaultCellStyle.BackColor = Color.Red Then
                 pactado = "Si"
 
-                ' Sets the class field that later file names read. With no red row, it keeps
-                ' whatever value it held before.
-                FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
                 Dim sSql As String
 
                 sSql = "SELECT  SUM(TOTAL) FROM HORARIOS.CUADRO_PROMEDIOS_DETALLE CPD

@@ -518,7 +518,7 @@ Partial Class Trabajadores
         '
         'cmd_DetalleHorasExtra
         '
-        Me.cmd_DetalleHorasExtra.Location = New System.Drawing.Point(1255, 23)
+        Me.cmd_DetalleHorasExtra.Location = New System.Drawing.Point(1100, 23)
         Me.cmd_DetalleHorasExtra.Margin = New System.Windows.Forms.Padding(2)
         Me.cmd_DetalleHorasExtra.Name = "cmd_DetalleHorasExtra"
         Me.cmd_DetalleHorasExtra.Size = New System.Drawing.Size(56, 46)
@@ -533,7 +533,7 @@ Partial Class Trabajadores
         Me.Grid_Extra.Location = New System.Drawing.Point(3, 6)
         Me.Grid_Extra.Name = "Grid_Extra"
         Me.Grid_Extra.RowHeadersWidth = 51
-        Me.Grid_Extra.Size = New System.Drawing.Size(1137, 708)
+        Me.Grid_Extra.Size = New System.Drawing.Size(1090, 708)
         Me.Grid_Extra.TabIndex = 35
         '
         'DataGridViewTextBoxColumn1

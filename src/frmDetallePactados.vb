@@ -50,11 +50,11 @@ Public Class frmDetallePactados
         Dim Servicio As New WebServiceEnvioUnico.WebService1SoapClient
 
 
-        Txt = "SELECT A.NOMBRE ACTIVIDAD,SUM(HORAS) HORAS, SUM(TOTAL) IMPORTE " &
+        Txt = "SELECT NVL(A.NOMBRE,C.ACTIVIDAD) ACTIVIDAD,SUM(HORAS) HORAS, SUM(TOTAL) IMPORTE " &
                 " FROM HORARIOS.CUADRO_PROMEDIOS_DETALLE C" &
-                " INNER Join HORARIOS.ACTIVIDAD A ON (A.ACTIVIDAD_ID=C.ACTIVIDAD_ID)" &
+                " LEFT Join HORARIOS.ACTIVIDAD A ON (A.ACTIVIDAD_ID=C.ACTIVIDAD_ID)" &
                 " WHERE CODIGO_PRODUCTOR ='" & Replace(CodProductor, "'", "''") & "' AND TO_CHAR(FECHA,'MMYYYY')='" & Replace(FiltroFecha, "'", "''") & "'" &
-                " GROUP BY A.NOMBRE ORDER BY A.NOMBRE"
+                " GROUP BY NVL(A.NOMBRE,C.ACTIVIDAD) ORDER BY 1"
 
         Resultado = Servicio.ObtenerTabla(Txt, My.Settings.Password)
 

@@ -46,7 +46,8 @@ Public Class frmListas
                            "FROM HORARIOS.TRABAJADOR T " &
                            "WHERE ACTIVO=1 AND NOT CODIGO_PRODUCTOR IS NULL " &
                            "AND T.CENTRO_ID IN (SELECT CODINSTALACION FROM SIDECU1.INSTALACIONES " &
-                           "WHERE ALIAS LIKE '" & Replace(Centro, "'", "''") & "%')"
+                           "WHERE ALIAS LIKE '" & Replace(Centro, "'", "''") & "%') " &
+                           "AND UPPER(NOMBRE) LIKE '%" & UCase(Replace(txt_Filtro.Text, "'", "''")) & "%'"
                 DataGrid.Columns(0).HeaderText = "Codigo"
                 DataGrid.Columns(1).HeaderText = "Nombre"
                 DataGrid.Columns(2).HeaderText = "Jornada"

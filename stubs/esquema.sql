@@ -292,3 +292,38 @@ CREATE TABLE sidecu1.gastos_desplazamiento (
     combustible numeric NOT NULL DEFAULT 0,
     peaje numeric NOT NULL DEFAULT 0
 );
+
+-- Funciones del programa que ningún botón llama hoy: los días de vacaciones (AccesoBD.DesGloseVacaciones),
+-- los ERTE de LIBRA (Trabajadores.AnadirERTE), los contratos de LIBRA (PreciosPactados) y los ERTE de
+-- cada empleado que Funciones.ObtenerPorcentajeReduccionAct consulta con la sintaxis de SQL Server.
+CREATE TABLE horarios.trabajador_vacacion_detalle (
+    trabajador_id integer,
+    fecha timestamp(0),
+    PRIMARY KEY (trabajador_id, fecha)
+);
+CREATE TABLE libra.rh_incidencias_lg (
+    trabajador varchar(20),
+    f_inicio timestamp(0),
+    f_fin timestamp(0),
+    situacion varchar(3)
+);
+CREATE TABLE horarios.centro (centro_id integer PRIMARY KEY);
+CREATE TABLE libra.rh_trabajador_contratos_horas (
+    codigo_trabajador varchar(20),
+    fecha_contrato timestamp(0),
+    fecha_validez timestamp(0),
+    horas_contrato numeric
+);
+CREATE TABLE horarios.employees (
+    employeeid integer PRIMARY KEY,
+    employeecode varchar(20)
+);
+CREATE TABLE horarios.unemployment (
+    employeeid integer,
+    percentageunemployment numeric,
+    startdate timestamp(0),
+    enddate timestamp(0)
+);
+CREATE DOMAIN sidecu1.datetime AS timestamp(0);
+CREATE FUNCTION sidecu1.isnull(numeric, numeric) RETURNS numeric
+    LANGUAGE sql IMMUTABLE AS $$ SELECT coalesce($1, $2) $$;

@@ -120,4 +120,68 @@ Public Class Actualizar
         Assert.Equal(Envio, Filas(Ventana, "Grid_Datos"))
         Ventana.Close()
     End Sub
+
+    <Fact>
+    Public Sub UnErteRehaceElContratoDelTrabajador()
+        Dim Ventana = Abrir()
+        Pulsar(Ventana, "cmd_Actualizar_Click")
+        Sql("INSERT INTO libra.rh_incidencias_lg SELECT '1002', m + interval '2 days', m + interval '9 days', 'ERF' FROM (SELECT date_trunc('month', now()) m) x")
+        Dim Primero As New Date(Now.Year, Now.Month, 1)
+        Llamar(Ventana, "AnadirERTE", Primero, Primero.AddMonths(1).AddDays(-1))
+        ' El contrato de 1002 empieza de nuevo el día siguiente al fin del ERTE.
+        Assert.Equal(Primero.AddDays(10), CDate(Valor("SELECT string_agg(fecha_alta::text, ';') FROM horarios.trabajador_contrato_libra WHERE codigo_trabajador = '1002'")))
+        Ventana.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LasBajasDelMesSeCasanConSuTrabajador()
+        ' 1002 tiene dos bajas en el mes; 1001, que va antes, ninguna: la última de 1002 es la suya.
+        Sql("INSERT INTO libra.rh_trabajador_alta_baja SELECT '1002', date_trunc('month', now()) + d, 'B' FROM (VALUES (interval '4 days'), (interval '19 days')) b(d)")
+        Dim Ventana = Abrir()
+        Llamar(Ventana, "CrearTablaAltaBajaContratos2")
+        Assert.Equal(1L, Valor("SELECT count(*) FROM horarios.trabajador_contrato_libra WHERE codigo_trabajador = '1002' AND fecha_baja = date_trunc('month', now()) + interval '19 days'"))
+        Ventana.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ElDesgloseDeVacacionesSoloRehaceSuMes()
+        Sql("INSERT INTO horarios.trabajador_vacacion_detalle SELECT 102, date_trunc('month', now()) + interval '1 month' + d * interval '1 day' FROM generate_series(0, 2) d")
+        Modulo("AccesoBD", "DesGloseVacaciones", "= 5", Format(Now, "MMyyyy"))
+        Assert.Equal(3L, Valor("SELECT count(*) FROM horarios.trabajador_vacacion_detalle WHERE fecha >= date_trunc('month', now()) + interval '1 month'"))
+        ' La semana de vacaciones de 1002, día a día.
+        Assert.Equal(5L, Valor("SELECT count(*) FROM horarios.trabajador_vacacion_detalle WHERE fecha < date_trunc('month', now()) + interval '1 month'"))
+    End Sub
+
+    <Fact>
+    Public Sub LaReduccionDeJornadaSaleDelErteDelEmpleado()
+        Dim Dia As New Date(Now.Year, Now.Month, 10)
+        Assert.Equal(100.0, Modulo("Funciones", "ObtenerPorcentajeReduccionAct", Dia, "1002"))
+        Sql("INSERT INTO employees VALUES (1, '1002'); INSERT INTO unemployment VALUES (1, 50, date_trunc('month', now()), NULL)")
+        Assert.Equal(50.0, Modulo("Funciones", "ObtenerPorcentajeReduccionAct", Dia, "1002"))
+    End Sub
+
+    <Fact>
+    Public Sub ElFiniquitoSoloAjustaLosContratosCortos()
+        ' El jueves 15/01/2026 acaba un contrato de dos semanas, que no se ajusta, y otro de cuatro días.
+        Assert.Equal(0.0, Modulo("Funciones", "ObtenerHorasFiniquito", 20.0, #1/1/2026#, #1/15/2026#, CByte(0)))
+        Assert.Equal(23.75, Modulo("Funciones", "ObtenerHorasFiniquito", 20.0, #1/12/2026#, #1/15/2026#, CByte(0)))
+    End Sub
+
+    <Fact>
+    Public Sub SinContratoLaFechaDeAltaEsLaDeSiempre()
+        Assert.Equal(#1/1/1900#, Modulo("AccesoBD", "ObtenerFechaDeAlta", "9999"))
+    End Sub
+
+    <Fact>
+    Public Sub ElPromedioDeVacacionesPactadasEmpiezaEnElUltimoContrato()
+        Dim Primero As New Date(Now.Year, Now.Month, 1)
+        Dim Ultimo = Primero.AddMonths(1).AddDays(-1)
+        Sql("UPDATE trabajador SET id_form_h_pactadas = 8462159 WHERE trabajador_id = 102; INSERT INTO horarios.centro VALUES (5); INSERT INTO trabajador_actividad VALUES (102, 1, 0)")
+        ' Sin vacaciones ni contrato anteriores no hay fecha desde la que contar: el promedio es 0.
+        Modulo("PreciosPactados", "cuadroPreciosPactados_anadirVacaciones", 5, Primero, Ultimo)
+        Assert.Equal(0D, CDec(Valor("SELECT total FROM cuadro_promedios_detalle WHERE trabajador_id = 102 AND actividad = 'PROMEDIO VACACIONES'")))
+        Sql("INSERT INTO libra.rh_trabajador_contratos_horas (codigo_trabajador, fecha_contrato) VALUES ('1002', date_trunc('month', now()) - interval '60 days')")
+        Dim Vacaciones As Object = Modulo("PreciosPactados", "obtenerDatosdeTrabajadoresDeVacaciones", 5, Primero, Ultimo)
+        Assert.Equal(Primero.AddDays(-60), Vacaciones(0).fechaInicioCalculo)
+    End Sub
 End Class

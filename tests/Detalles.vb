@@ -31,7 +31,7 @@ Public Class Detalles
         Dim Rejillas = Detalle("grid_PreciosPactados", "1001", "cmd_DetallePrecioPactado_Click", "grid_PreciosPactados", "grid_PactadosPorActividad", "Grid_PactadosDia")
         Assert.Equal(4, Rejillas(0).Count)
         Assert.Equal(74D, Suma(Rejillas(0), 3))                          ' 60 de AADD y 14 de regularización, como la pestaña
-        Assert.Equal({"AADD|6|60"}, Rejillas(1))
+        Assert.Equal({"AADD|6|60", "PROMEDIO VACACIONES|1|14"}, Rejillas(1))   ' la regularización no tiene actividad
         Assert.Equal(74D, Suma(Rejillas(2), 2))
         Assert.Equal(4, Rejillas(2).Count)
     End Sub
@@ -79,5 +79,43 @@ Public Class Detalles
         Cerrada.Show()
         Cerrada.Close()
         Assert.Equal("0", Cerrada.DevolverCodigo())
+
+        Dim Filtrada As New frmListas
+        Filtrada.EstablecerCentro("OVIEDO")
+        Filtrada.EstablecerFiltro("fernandez")
+        Filtrada.Show()
+        Assert.Equal({"1002|FERNANDEZ DIAZ, JUAN|1"}, Actualizar.Filas(Filtrada, "DataGrid"))
+        CType(Campo(Filtrada, "txt_Filtro"), TextBox).Text = "LOPEZ"
+        Assert.Equal({"1001|GARCIA LOPEZ, MARIA|0"}, Actualizar.Filas(Filtrada, "DataGrid"))
+        Filtrada.Close()
+    End Sub
+
+    <Fact>
+    Public Sub VerDetalleSinFilaElegidaNoAbreNada()
+        Dim Abiertas As Integer = 0
+        Using Dlg As New Dialogos
+            Dlg.AlAbrir = Sub(F) Abiertas += 1
+            Dim Ventana = Actualizar.Abrir()
+            Pulsar(Ventana, "cmd_Actualizar_Click")
+            For Each Rejilla In {"grid_PreciosPactados", "grid_DiasTrabajados", "Grid_Datos", "Grid_Extra", "Grid_Nocturnidad"}
+                CType(Campo(Ventana, Rejilla), DataGridView).CurrentCell = Nothing
+            Next
+            For Each Manejador In {"cmd_DetallePrecioPactado_Click", "cmd_VerDetalleDiasTrabajados_Click", "cmd_VerDetalleEnvioUnico_Click", "Cmd_DetalleHorasExtra_Click", "cmd_VerDetalleHNocturnidad_Click"}
+                Pulsar(Ventana, Manejador)
+            Next
+            Application.DoEvents()
+            Ventana.Close()
+        End Using
+        Assert.Equal(0, Abiertas)
+    End Sub
+
+    <Fact>
+    Public Sub ElBotonVerDetalleDeLasHorasExtraSeVe()
+        Dim Ventana = Actualizar.Abrir()
+        Dim Pestaña = CType(Campo(Ventana, "TabHExtraNocturnidad"), TabPage)
+        Dim Boton = CType(Campo(Ventana, "cmd_DetalleHorasExtra"), Button)
+        Assert.True(New Rectangle(Point.Empty, Pestaña.Size).Contains(Boton.Bounds))
+        Assert.False(CType(Campo(Ventana, "Grid_Extra"), DataGridView).Bounds.IntersectsWith(Boton.Bounds))
+        Ventana.Close()
     End Sub
 End Class

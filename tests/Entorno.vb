@@ -55,7 +55,15 @@ Public Module Entorno
     End Function
 
     Public Function Llamar(Objeto As Object, Metodo As String, ParamArray Argumentos() As Object) As Object
-        Dim M As MethodInfo = Objeto.GetType().GetMethod(Metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        Return Invocar(Objeto.GetType().GetMethod(Metodo, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public), Objeto, Argumentos)
+    End Function
+
+    ' Un procedimiento de un módulo del programa (AccesoBD, Funciones...), que es Friend.
+    Public Function Modulo(Nombre As String, Metodo As String, ParamArray Argumentos() As Object) As Object
+        Return Invocar(GetType(frmLogin).Assembly.GetType("EnvioUnico." & Nombre).GetMethod(Metodo, BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public), Nothing, Argumentos)
+    End Function
+
+    Private Function Invocar(M As MethodInfo, Objeto As Object, Argumentos() As Object) As Object
         Try
             Return M.Invoke(Objeto, Argumentos)
         Catch ex As TargetInvocationException

@@ -58,6 +58,36 @@ Public Class FicherosNominas
     End Sub
 
     <Fact>
+    Public Sub FicherosNominasSinFilasTodoPactadoLlevanElMes()
+        ' Sin Actualizar no hay ninguna fila roja en Precios Pactados: los nombres llevan igualmente el mes.
+        Using Dlg As New Dialogos With {.Respuesta = DialogResult.Yes}
+            Dim Ventana = Actualizar.Abrir()
+            Pulsar(Ventana, "cmd_Nominas_Click")
+            Ventana.Close()
+        End Using
+        Assert.Equal({" _ OVIEDO _ 204.csv", " _ OVIEDO _ 304.csv", " _ OVIEDO _ PRECIOS PACTADOS.csv", " _ OVIEDO _ VARIABLESDESPLAZAMIENTO.csv"}.Select(Function(f) Mes & f),
+                     Directory.GetFiles("c:/temp").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+    End Sub
+
+    <Fact>
+    Public Sub SinLaApiDeHorariosNoSeEscribenLasVariables()
+        Dim Ajustes = CType(GetType(frmLogin).Assembly.GetType("EnvioUnico.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Using Dlg As New Dialogos With {.Respuesta = DialogResult.Yes}
+            Dim Ventana = Actualizar.Abrir()
+            ' Una ruta que la API no tiene (404) y un puerto donde nadie escucha.
+            For Each Url In {UrlApi & "/otra/", "http://127.0.0.1:9/"}
+                Ajustes("UrlApiHorarios") = Url
+                Pulsar(Ventana, "cmd_Nominas_Click")
+                Assert.Equal("Ficheros generados en la carpeta C:/temp/ ", Dlg.Mensajes.Last())
+            Next
+            Ventana.Close()
+            Assert.Equal(2, Dlg.Mensajes.Where(Function(m) m.StartsWith("Error")).Count())
+        End Using
+        Assert.Empty(Directory.GetFiles("c:/temp", "*VARIABLES*"))
+        Assert.Equal(3, Directory.GetFiles("c:/temp").Length)
+    End Sub
+
+    <Fact>
     Public Sub FicherosNominasCanceladoNoEscribeNada()
         Using Dlg As New Dialogos With {.Respuesta = DialogResult.No}
             Dim Ventana = Actualizar.Abrir()

@@ -118,4 +118,77 @@ Public Class Propuestas
         Otra.Close()
         Ventana.Close()
     End Sub
+
+    <Fact>
+    Public Sub GrabarValidaYAnulaCadaSemanaEnSuCentro()
+        ' 1001 trabaja también una semana en GIJON (20): el detalle de OVIEDO la lista con su centro.
+        Dim Ventana = Actualizar.Abrir()
+        Pulsar(Ventana, "cmd_Actualizar_Click")
+        Ventana.Close()
+        Sql("INSERT INTO trabajador_horas_semanales (codigo_productor, centro_id, fecha_inicio, fecha_fin, dias, horas_contrato)
+             SELECT 1001, 20, l + interval '7 days', l + interval '13 days', 5, 10 FROM (SELECT date_trunc('week', date_trunc('month', now())) l) x")
+        Dim Gijon = Function(D As DetalleTrabajador) CType(Campo(D, "Grid_Datos"), DataGridView).Rows.Cast(Of DataGridViewRow)().Single(Function(f) CStr(f.Cells("CENTRO").Value) = "GIJON")
+        Dim Detalle As New DetalleTrabajador
+        Using Dlg As New Dialogos
+            Detalle.EstablecerInstalacion(5)
+            Detalle.EstablecerTrabajador("1001", "", Format(Now, "MMyyyy"), "")
+            Detalle.Show()
+            Assert.Equal("20", CStr(Gijon(Detalle).Cells("CENTRO_ID").Value))
+            Gijon(Detalle).Cells("VALIDADO").Value = True
+            Pulsar(Detalle, "cmd_Grabar_Click")
+            Detalle.Close()
+        End Using
+        Assert.Equal(1L, Valor("SELECT count(*) FROM horarios_validados WHERE codinstalacion = 20 AND codigo_productor = '1001' AND horas = 10 AND anulacion_validacion IS NULL"))
+
+        ' Las horas de la semana de GIJON cambian: se anula la validación de GIJON.
+        Sql("UPDATE trabajador_horas_semanales SET horas_contrato = 12 WHERE centro_id = 20")
+        Detalle = New DetalleTrabajador
+        Detalle.EstablecerInstalacion(5)
+        Detalle.EstablecerTrabajador("1001", "", Format(Now, "MMyyyy"), "")
+        Detalle.Show()
+        Assert.Equal("Red", Gijon(Detalle).DefaultCellStyle.BackColor.Name)
+        Detalle.Close()
+        Assert.Equal(1L, Valor("SELECT count(*) FROM horarios_validados WHERE codinstalacion = 20 AND anulacion_validacion IS NOT NULL"))
+    End Sub
+
+    <Fact>
+    Public Sub OtroAñoSeActualizaValidaYEliminaEnEseAño()
+        Dim DeEseAño = Function(Codigo As String) Valor("SELECT numpropuesta FROM trabajadores_envio_unico WHERE codigo_trabajador = '" & Codigo & "' AND fecha = date_trunc('month', now()) - interval '1 year'")
+        Using Dlg As New Dialogos
+            Dim Ventana = Actualizar.Abrir()
+            CType(Campo(Ventana, "cbo_Anho"), ComboBox).Text = CStr(Now.Year - 1)
+            Pulsar(Ventana, "cmd_Actualizar_Click")
+            ' 1003 entró este año.
+            Assert.Equal({"1002", "1001"}, Actualizar.Filas(Ventana, "Grid_Datos").Select(Function(f) f.Substring(0, 4)).ToArray())
+            Marcar(Ventana, "1001")
+            Pulsar(Ventana, "cmd_Enviar_Click")
+            Assert.Equal(1D, CDec(DeEseAño("1001")))
+            Pulsar(Ventana, "cmd_Actualizar_Click")
+            Marcar(Ventana, "1001")
+            Pulsar(Ventana, "cmd_EliminarPropuesta_Click")
+            Assert.Equal("1 propuestas eliminadas correctamente", Dlg.Mensajes.Last())
+            Assert.IsType(Of DBNull)(DeEseAño("1001"))
+            Ventana.Close()
+        End Using
+        Assert.Equal(0L, Valor("SELECT count(*) FROM trabajadores_envio_unico WHERE fecha >= date_trunc('month', now())"))
+    End Sub
+
+    <Fact>
+    Public Sub UnaFilaSinNumeroDePropuestaSeColoreaYSeValida()
+        Using Dlg As New Dialogos
+            Dim Ventana = Actualizar.Abrir()
+            Pulsar(Ventana, "cmd_Actualizar_Click")
+            For Each Fila As DataGridViewRow In CType(Campo(Ventana, "Grid_Datos"), DataGridView).Rows
+                If Not Fila.IsNewRow Then Fila.Cells("NUMPROPUESTA").Value = ""
+            Next
+            Llamar(Ventana, "ColoreaGrid")
+            Assert.Equal("Red", Actualizar.Colores(Ventana, "Grid_Datos")("1001"))
+            Marcar(Ventana, "1001")
+            Pulsar(Ventana, "cmd_EliminarPropuesta_Click")
+            Pulsar(Ventana, "cmd_Enviar_Click")
+            Assert.Equal({"0 propuestas eliminadas correctamente", "1 Horarios Validados"}, Dlg.Mensajes)
+            Assert.Equal(1D, CDec(Propuesta("1001")))
+            Ventana.Close()
+        End Using
+    End Sub
 End Class
