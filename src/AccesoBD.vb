@@ -67,7 +67,7 @@ Module AccesoBD
         observaciones = propuesta.Observaciones.ToString()
         fecha_inicio_increento_salarial = fecInicioVariacion.ToString("dd/MM/yyyy")
         fecha_fin_incremento_salarial = fecFinVariacion.ToString("dd/MM/yyyy")
-        ws.guardarDatosContratoVariacion(Instalacion, fecInicioVariacion, fecFinVariacion,
+        lnCODIGO = ws.guardarDatosContratoVariacion(Instalacion, fecInicioVariacion, fecFinVariacion,
                                          My.Settings.Password, empresa, delegacion, dni, fechaPagado, usuario_propuesta, usuario_fecha_propuesta, subempresa,
                                          codigo_trabajador, horas_jornada_completa, horas_contrato, porc_horas, horas_lunes, horas_martes, horas_miercoles,
                                          horas_jueves, horas_viernes, horas_sabado, horas_domingo, observaciones, fecha_inicio_increento_salarial,
@@ -296,7 +296,7 @@ Module AccesoBD
         NIFSinChequeador = dni
         If Longdni <> 9 Then
             CalculaNIF = False
-
+            Exit Function
         End If
 
         If soloLetra.Contains("X") Or soloLetra.Contains("x") Then
@@ -449,7 +449,7 @@ l0:
                    AND FECHA_INICIO = TO_DATE('" & Fecha_Inicio.ToString("dd/MM/yyyy") & "', 'DD/MM/YYYY')"
             ws.InsercionUpdate(Sql, My.Settings.Password)
         Catch Ex As Exception
-
+            MsgBox(Ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -671,6 +671,7 @@ l0:
         Dim FechaAux As Date
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
         TrabajadorId = ObtenerIdTrabajador(CodProductor, Instalaciones)
+        If TrabajadorId = "-1" Then Exit Sub
         ObtenerHorasContrato(CodProductor, HorasContrato, Fecha_Fin)
         If HorasContrato = Math.Round((Promedio / 60)) Then
             FechaInicio = ObtenerPrimerDiaSemana(FechaInicio)

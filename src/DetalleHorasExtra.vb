@@ -27,7 +27,7 @@ Public Class DetalleHorasExtra
                         WHERE     
                             CODIGO_PRODUCTOR ='" & Replace(CodProductor, "'", "''") & "' AND TO_CHAR(FECHA,'MMYYYY')='" & Replace(FiltroFecha, "'", "''") & "' AND
                             NOT TRABAJADOR3_ID IS NULL AND TRABAJADOR3_ID <> 0 AND T.CODIGO_PRODUCTOR <> '0' AND NOT T.CODIGO_PRODUCTOR IS NULL)
-                     GROUP BY CODIGO_PRODUCTOR,TRUNC(FECHA)"
+                     GROUP BY CODIGO_PRODUCTOR,TRUNC(FECHA) ORDER BY TRUNC(FECHA)"
 
         Dim DT As DataTable = Ws.ObtenerTabla(str, My.Settings.Password)
 

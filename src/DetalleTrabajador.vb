@@ -101,7 +101,7 @@ Public Class DetalleTrabajador
             End If
         Next
 
-        MsgBox("Horarios Validados correctamente", MsgBoxStyle.OkCancel)
+        MsgBox("Validaciones grabadas correctamente", MsgBoxStyle.Information)
         Actualizar()
 
     End Sub

@@ -39,7 +39,7 @@ Module Funciones
 
         Catch ex As Exception
             MsgBox(Err.Description, vbCritical, "Consulta")
-            Stop
+            Return Nothing
         End Try
     End Function
 

@@ -216,9 +216,9 @@ Module PreciosPactados
                     , 1, 1," & promedioTrabajoAñoCompleto.ToString().Replace(",", ".") & ")"
                 ws.InsercionUpdate(sql2, My.Settings.Password)
             Catch ex As Exception
-                ' A failed insert shows a box and the loop moves on, so the other workers still
-                ' get their rows.
-                MsgBox("error")
+                ' A failed insert shows a box with the cause and the loop moves on, so the other
+                ' workers still get their rows.
+                MsgBox("error: " & ex.Message)
             End Try
 
 

@@ -6,11 +6,11 @@ Public Class Rh_cnt_cab
     Private status_v As String = ""
     Private delegacion_v As String = ""
     Private dni_v As String = ""
-    Private fecha_validez_v As String = CStr(CDate(Nothing))
+    Private fecha_validez_v As Date = Nothing
     Private usuario_propuesta_v As String = ""
     Private usuario_fecha_propuesta_v As Date = Nothing
     Private usuario_validacion_v As String = ""
-    Private usuario_fecha_validacion_v As String = CStr(CDate(Nothing))
+    Private usuario_fecha_validacion_v As Date = Nothing
     Private subempresa_v As String = ""
     Private codigo_trabajador_v As String = ""
     Private centroTrabaja As String

@@ -451,6 +451,7 @@ Partial Public Class Trabajadores
         frmDetallecargo.EstablecerCodProductor(Grid_Nocturnidad.CurrentRow.Cells(0).Value)
         frmDetallecargo.EstablecerMes(Filtro)
         frmDetallecargo.ShowDialog()
+        frmDetallecargo.Dispose()
 
         frmDetallecargo = Nothing
 

@@ -90,10 +90,8 @@ Partial Public Class Trabajadores
 
             MontoTotal = CDbl(Tabla.Rows(i).Item("HORAS_EXTRA").ToString())
             Horas = CDbl(Tabla.Rows(i).Item("HORAS"))
-            ' Math.Round with no digits rounds to a whole number, using banker's rounding: 100
-            ' over 8 hours is 12.5, which becomes 12. The holiday-bonus loop below keeps two
-            ' decimals instead.
-            Media = CDbl(Math.Round(Tabla.Rows(i).Item("HORAS_EXTRA") / Tabla.Rows(i).Item("HORAS")))
+            ' Two decimals, as in the holiday-bonus loop below: 100 over 8 hours is 12.5.
+            Media = CDbl(Math.Round(Tabla.Rows(i).Item("HORAS_EXTRA") / Tabla.Rows(i).Item("HORAS"), 2))
 
             ' Cells follow the grid's column order: code, name, hours, average, holiday bonus,
             ' overtime amount, percentage. Overtime rows put 0 in the holiday-bonus cell.

@@ -98,7 +98,7 @@ Public Class Propuestas
             Dim Detalle = Abrir()
             CType(Campo(Detalle, "Grid_Datos"), DataGridView).Rows(1).Cells("VALIDADO").Value = True
             Pulsar(Detalle, "cmd_Grabar_Click")
-            Assert.Equal({"Horarios Validados correctamente"}, Dlg.Mensajes)
+            Assert.Equal({"Validaciones grabadas correctamente"}, Dlg.Mensajes)
             Detalle.Close()
         End Using
         Assert.Equal(1L, Valor("SELECT count(*) FROM horarios_validados WHERE codigo_productor = '1001' AND codusuario = 1 AND horas = 35 AND anulacion_validacion IS NULL"))
