@@ -92,11 +92,11 @@ Module FuncionesAux
     End Function
 
     Function ObtenerPrimerDiaMes(Fecha As DateTime) As DateTime
-        Return "01/" & Month(Fecha) & "/" & Year(Fecha)
+        Return New Date(Year(Fecha), Month(Fecha), 1)
     End Function
     Function ObtenerUltimoDiaMes(Fecha As DateTime) As DateTime
         Dim FechaUltimoDia As DateTime
-        Dim FechaPrimerDia As DateTime = "01/" & Month(Fecha) & "/" & Year(Fecha)
+        Dim FechaPrimerDia As DateTime = New Date(Year(Fecha), Month(Fecha), 1)
         FechaUltimoDia = DateAdd(DateInterval.Month, 1, FechaPrimerDia)
         FechaUltimoDia = DateAdd(DateInterval.Day, -1, FechaUltimoDia)
         Return FechaUltimoDia
