@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports EnvioUnico.WebService
+Imports EnvioUnico.WebServiceEnvioUnico
 Imports EnvioUnico.Funciones
 Imports System.Math
 
