@@ -10,7 +10,7 @@ Public Class DetalleDiasTrabajados
         FiltroFecha = Mes
     End Sub
 
-    Private Sub frmDetallePactados_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub DetalleDiasTrabajados_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CargarGridDetalleDiasTrabajados()
     End Sub
 

@@ -148,7 +148,7 @@ Module PreciosPactados
         Dim arrTrabajadorVacaciones() As trabajadorPromedioVacacion
         Dim sql As String
         Dim sql2 As String
-        Dim NumDiasCahtetos As Integer
+        Dim NumDiasCalculo As Integer
         Dim numTotalHorasAño As Double
         Dim promedioTrabajoAñoCompleto As Double
         Dim fechaInicioCalculo As Date
@@ -196,13 +196,13 @@ Module PreciosPactados
 
 
             'ESTO ES EL CALCULO DE LOS DIAS ENTRE LAS FECHAS PARA PODER CALCULAR LAS HORAS REALES QUE HA HECHO EL CHICO TRABAJANDO
-            NumDiasCahtetos = DateDiff("D", fechaInicioCalculo, arrTrabajadorVacaciones(p).fechaInicioVacacion)
+            NumDiasCalculo = DateDiff("D", fechaInicioCalculo, arrTrabajadorVacaciones(p).fechaInicioVacacion)
 
-            If NumDiasCahtetos <> 0 And Not arrTrabajadorVacaciones(p).esFechaInicioCalculoNula Then
+            If NumDiasCalculo <> 0 And Not arrTrabajadorVacaciones(p).esFechaInicioCalculoNula Then
                 ' The hours from the days before the vacation are averaged and scaled to a week.
                 ' Example: 120 hours over 60 days gives 120 / 60 * 7 = 14. With zero days, or no
                 ' calculation start date, the value stays 0.
-                promedioTrabajoAñoCompleto = numTotalHorasAño / NumDiasCahtetos * 7
+                promedioTrabajoAñoCompleto = numTotalHorasAño / NumDiasCalculo * 7
             End If
 
             Try

@@ -203,7 +203,7 @@ Partial Public Class Trabajadores
 
     Private Sub cmd_PorcJorn_CSV()
 
-        Dim dd As StreamWriter
+        Dim fichero As StreamWriter
         Dim rutaEUPorcJorn As String
         Dim nombreEUPorcJorn As String
         Dim rutaEnvioUnico204 As String
@@ -230,9 +230,9 @@ Partial Public Class Trabajadores
         Dim porcJorn As String
         Dim tipoJorn As String
         Dim FechaFITemp As Date
-        Dim FechaPrimerDiaCuadro As Date
+        Dim FechaUltimoDiaCuadro As Date
         Dim PrimerDiaTrabajado As String
-        Dim Primer_Dia_Baja As Integer
+        Dim AnhoBaja As Integer
         Dim FechaFin_Dt As Date
         Dim FechaFin As String
         Dim lunes As String
@@ -266,7 +266,7 @@ Partial Public Class Trabajadores
             If fila.DefaultCellStyle.BackColor = Color.Green Then
 
                 Dim sSql As String
-                Dim scodEmpresaContrato As String
+                Dim sCodConvenio As String
 
                 sSql = "SELECT CODEMPRESA FROM EMPRESAS WHERE EU = 1 AND CODINSTALACION = " & Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text) & " "
                 iCodEmpresa = CInt(WebService.DevolverString(sSql, My.Settings.Password))
@@ -280,15 +280,15 @@ Partial Public Class Trabajadores
                 ' CDate uses the current culture, so this reads as the first of the month only
                 ' under day-first date formats.
                 FechaFITemp = CDate("01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo())
-                FechaPrimerDiaCuadro = FuncionesAux.ObtenerUltimoDiaMes(FechaFITemp)
+                FechaUltimoDiaCuadro = FuncionesAux.ObtenerUltimoDiaMes(FechaFITemp)
                 PrimerDiaTrabajado = AccesoBD.ObtenerDiaSemana(CDate(fila.Cells("FECHA_INICIO").Value))
-                Primer_Dia_Baja = Year(CDate(fila.Cells("FECHA_BAJA").Value))
+                AnhoBaja = Year(CDate(fila.Cells("FECHA_BAJA").Value))
                 ' Year 1 means the leave-date cell holds the default date, so the worker has no
                 ' leave. The end date is then left blank and the month-end value is used for date
                 ' logic.
-                If Primer_Dia_Baja = 1 Then
+                If AnhoBaja = 1 Then
                     FechaFin = ""
-                    FechaFin_Dt = FechaPrimerDiaCuadro
+                    FechaFin_Dt = FechaUltimoDiaCuadro
                 Else
                     FechaFin = fila.Cells("FECHA_BAJA").Value
                     FechaFin_Dt = CDate(fila.Cells("FECHA_BAJA").Value)
@@ -341,24 +341,24 @@ Partial Public Class Trabajadores
 
                 'OBTención Convenio
                 Dim sSql_Convenio As String
-                ' Takes the contract row with the latest start on or before FechaPrimerDiaCuadro
+                ' Takes the contract row with the latest start on or before FechaUltimoDiaCuadro
                 ' for each worker, matched by the A3 code. Quotes in the code are doubled. LIKE
                 ' treats any % or _ in the code as wildcards.
                 sSql_Convenio = " SELECT CONVENIO_ID 
                                          FROM HORARIOS.TRABAJADOR_LABORAL TL INNER JOIN HORARIOS.TRABAJADOR T ON (T.TRABAJADOR_ID = TL.TRABAJADOR_ID)
                                          WHERE (T.TRABAJADOR_ID,FECHA_INICIO) IN (
                                             SELECT TRABAJADOR_ID,MAX(FECHA_INICIO) FROM HORARIOS.TRABAJADOR_LABORAL
-                                            WHERE FECHA_INICIO  <= " & Funciones.ObtenerFechaOracle(FechaPrimerDiaCuadro) & "
+                                            WHERE FECHA_INICIO  <= " & Funciones.ObtenerFechaOracle(FechaUltimoDiaCuadro) & "
                                             GROUP BY TRABAJADOR_ID ) 
                                          AND T.CODIGO_PRODUCTOR_A3 LIKE '" & Replace(iCodTrab, "'", "''") & "'"
-                scodEmpresaContrato = WebService.DevolverString(sSql_Convenio, My.Settings.Password)
+                sCodConvenio = WebService.DevolverString(sSql_Convenio, My.Settings.Password)
                 'FIN OBTenciÓn Convenio
 
                 If porcJorn = 100 Then
 
                     ' For a full day, the agreement code decides the daily hours: 132302 gives
                     ' 7,50 and every other code gives 7,80. Rest days get 0.
-                    Select Case scodEmpresaContrato
+                    Select Case sCodConvenio
 
                         Case "132302"
                             If lunes = "Laborable" Then
@@ -514,7 +514,7 @@ Partial Public Class Trabajadores
 
                     ' When the leave date equals the start date, the daily hours come from the
                     ' agreement code.
-                    Select Case scodEmpresaContrato
+                    Select Case sCodConvenio
 
                         Case "132302"
                             ' CDbl reads "7,5" as 7.5 only under a comma-decimal culture. Under a
@@ -550,30 +550,30 @@ Partial Public Class Trabajadores
         nombreEUPorcJorn = FiltroFecha & " _ " & NombreInstalaciones & " _ " & "304.csv"
         rutaEUPorcJorn = "c:\temp\" & nombreEUPorcJorn
 
-        Dim utf8WithoutBom As New System.Text.UTF8Encoding(True)
+        Dim utf8WithBom As New System.Text.UTF8Encoding(True)
         ' The c:\temp folder must already exist or the StreamWriter throws. False overwrites any
         ' earlier file with the same name.
-        dd = New StreamWriter(rutaEUPorcJorn, False, utf8WithoutBom)
+        fichero = New StreamWriter(rutaEUPorcJorn, False, utf8WithBom)
         ' WriteLine after the final AppendLine leaves an extra blank line at the end of the file.
-        dd.WriteLine(sLineaPlana.ToString)
-        dd.Flush()
-        dd.Dispose()
+        fichero.WriteLine(sLineaPlana.ToString)
+        fichero.Flush()
+        fichero.Dispose()
 
 
         nombreEnvioUnico204 = FiltroFecha & " _ " & NombreInstalaciones & " _ " & "204.csv"
         rutaEnvioUnico204 = "c:\temp\" & nombreEnvioUnico204
 
-        dd = New StreamWriter(rutaEnvioUnico204, False, utf8WithoutBom)
-        dd.WriteLine(sLineaPlana_HorasPactadas.ToString)
-        dd.Flush()
-        dd.Dispose()
+        fichero = New StreamWriter(rutaEnvioUnico204, False, utf8WithBom)
+        fichero.WriteLine(sLineaPlana_HorasPactadas.ToString)
+        fichero.Flush()
+        fichero.Dispose()
 
 
     End Sub
 
     Private Sub cmd_Pactados_CSV()
 
-        Dim dd As StreamWriter
+        Dim fichero As StreamWriter
         Dim rutaEnvioUnico As String
         Dim nombreEnvioUnico As String
 
@@ -595,8 +595,7 @@ Partial Public Class Trabajadores
         Dim regularizacion As String
         Dim pactado As String
         Dim total As String
-        ' This local hides the class field and receives installation names, not a code.
-        Dim CodInstalacion As String
+        Dim NombreInstalaciones As String
 
         ' Sets the class field that later file names read.
         FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
@@ -649,17 +648,17 @@ Partial Public Class Trabajadores
 
         ' The same site lookup as in cmd_PorcJorn_CSV, so both files share the installation-name
         ' part of their names.
-        CodInstalacion = AccesoBD.ObtenerNombreInstalaciones(ObtenerInstalaciones(CInt(Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text))))
+        NombreInstalaciones = AccesoBD.ObtenerNombreInstalaciones(ObtenerInstalaciones(CInt(Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text))))
 
 
-        nombreEnvioUnico = FiltroFecha & " _ " & CodInstalacion & " _ " & "PRECIOS PACTADOS.csv"
+        nombreEnvioUnico = FiltroFecha & " _ " & NombreInstalaciones & " _ " & "PRECIOS PACTADOS.csv"
         rutaEnvioUnico = "c:\temp\" & nombreEnvioUnico
 
-        Dim utf8WithoutBom As New System.Text.UTF8Encoding(True)
-        dd = New StreamWriter(rutaEnvioUnico, False, utf8WithoutBom)
-        dd.WriteLine(sLineaPlana.ToString)
-        dd.Flush()
-        dd.Dispose()
+        Dim utf8WithBom As New System.Text.UTF8Encoding(True)
+        fichero = New StreamWriter(rutaEnvioUnico, False, utf8WithBom)
+        fichero.WriteLine(sLineaPlana.ToString)
+        fichero.Flush()
+        fichero.Dispose()
 
     End Sub
 

@@ -17,7 +17,7 @@ Partial Public Class Trabajadores
         Dim DNITrabajador As String
         Dim CentroId As String
         Dim CodProductor As String
-        Dim PrecioHora As Double
+        Dim PorcentajeJC As Double
         Dim DescripcionConcepto As String
         Dim FechaComp As String
 
@@ -103,7 +103,7 @@ Partial Public Class Trabajadores
 
         For I As Integer = 0 To DtHorasExtras.Rows.Count - 1 Step 1
             DNITrabajador = AccesoBD.ObtenerDNITrabajadorBD(DtHorasExtras.Rows(I).Item("CODIGO_PRODUCTOR").ToString)
-            PrecioHora = AccesoBD.ObtenerPorcetajeJC(DtHorasExtras.Rows(I).Item("CODIGO_PRODUCTOR").ToString, FiltroFecha)
+            PorcentajeJC = AccesoBD.ObtenerPorcetajeJC(DtHorasExtras.Rows(I).Item("CODIGO_PRODUCTOR").ToString, FiltroFecha)
 
             'Pasamos el concepto libra(código del producto extra-> en vez de mostrarlo con el código lo mostramos por nombre)
             Select Case DtHorasExtras.Rows(I).Item("CONCEPTO_LIBRA").ToString
@@ -121,7 +121,7 @@ Partial Public Class Trabajadores
                 DtHorasExtras.Rows(I).Item("CENTRO_ID").ToString,
                 DtHorasExtras.Rows(I).Item("HORAS_EXTRA").ToString,
                 DtHorasExtras.Rows(I).Item("PRECIO_EXTRA").ToString,
-                                PrecioHora.ToString, DescripcionConcepto}
+                                PorcentajeJC.ToString, DescripcionConcepto}
 
             Grid_Extra.Rows.Add(Fila)
         Next
@@ -232,7 +232,7 @@ Partial Public Class Trabajadores
     End Sub
 
 
-    Private Sub CrearTablaAltaBajaContratos2()
+    Private Sub CrearTablaAltaBajaContratosLibra()
         Dim strQueryLibra As String
         Dim strQueryBorrado As String
         Dim FechaInicioBaja As String
@@ -403,7 +403,7 @@ Partial Public Class Trabajadores
     Private Sub cmd_EliminarPropuesta_Click(sender As Object, e As EventArgs) Handles cmd_EliminarPropuesta.Click
         Dim ContPropuestas As Integer
         Dim FechaInicio As Date
-        Dim FechaMesAnterior As Date
+        Dim FechaPropuesta As Date
 
         ContPropuestas = 0
 
@@ -415,16 +415,16 @@ Partial Public Class Trabajadores
                 If Val(Grid_Datos.Rows(I).Cells("NUMPROPUESTA").Value) <> 0 Then
 
                     ''Recalculamos la fecha del mes seleccionado
-                    FechaMesAnterior = "01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo()
+                    FechaPropuesta = "01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo()
 
                     ''La fecha a partir de la que eliminamos corresponde a la menor de las dos fechas (La correcta)
                     FechaInicio = Grid_Datos.Rows(I).Cells("FECHA_INICIO").Value
 
-                    If FechaInicio > FechaMesAnterior Then
-                        FechaMesAnterior = Grid_Datos.Rows(I).Cells("FECHA_INICIO").Value
+                    If FechaInicio > FechaPropuesta Then
+                        FechaPropuesta = Grid_Datos.Rows(I).Cells("FECHA_INICIO").Value
                     End If
 
-                    AccesoBD.eliminarPropuesta(Grid_Datos.Rows(I).Cells("CODIGO_PRODUCTOR").Value, FechaMesAnterior, FechaInicio)
+                    AccesoBD.eliminarPropuesta(Grid_Datos.Rows(I).Cells("CODIGO_PRODUCTOR").Value, FechaPropuesta, FechaInicio)
 
                     ContPropuestas = ContPropuestas + 1
                 End If
@@ -437,7 +437,7 @@ Partial Public Class Trabajadores
 
     Private Sub cmd_VerDetalleHNocturnidad_Click(sender As Object, e As EventArgs) Handles cmd_VerDetalleHNocturnidad.Click
         If Grid_Nocturnidad.CurrentRow Is Nothing Then Exit Sub
-        Dim frmDetallecargo As New frmDetalleHorasNoct
+        Dim FrmDetalleNocturnidad As New frmDetalleHorasNoct
         Dim Año As String
         Dim Mes As String
         Dim Filtro As String
@@ -448,12 +448,12 @@ Partial Public Class Trabajadores
         Filtro = Mes & Año
 
 
-        frmDetallecargo.EstablecerCodProductor(Grid_Nocturnidad.CurrentRow.Cells(0).Value)
-        frmDetallecargo.EstablecerMes(Filtro)
-        frmDetallecargo.ShowDialog()
-        frmDetallecargo.Dispose()
+        FrmDetalleNocturnidad.EstablecerCodProductor(Grid_Nocturnidad.CurrentRow.Cells(0).Value)
+        FrmDetalleNocturnidad.EstablecerMes(Filtro)
+        FrmDetalleNocturnidad.ShowDialog()
+        FrmDetalleNocturnidad.Dispose()
 
-        frmDetallecargo = Nothing
+        FrmDetalleNocturnidad = Nothing
 
 
     End Sub

@@ -295,7 +295,7 @@ Partial Public Class Trabajadores
         Mes_Ant = NumMes.ToString("00")
         Ano_Ant = NumAno.ToString
     End Sub
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles cmd_ActualizardeGestor.Click
+    Private Sub cmd_ActualizardeGestor_Click(sender As Object, e As EventArgs) Handles cmd_ActualizardeGestor.Click
         ActualizarDelGestorHorarios(ListaInstalaciones)
 
     End Sub

@@ -11,7 +11,7 @@ Public Class frmDetalleHorasNoct
         FiltroFecha = MesyAno
     End Sub
 
-    Private Sub frmDetallePactados_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmDetalleHorasNoct_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CargarGridDetalleNocturnidad()
     End Sub
 

@@ -31,7 +31,7 @@ Public Class frmListas
             Listado = Lista
         End If
         CargarLista()
-        RellenarCombo(Consulta)
+        RellenarGrid(Consulta)
     End Sub
 
     Private Sub CargarLista()
@@ -57,7 +57,7 @@ Public Class frmListas
         End Select
     End Sub
 
-    Private Sub RellenarCombo(Consulta As String)
+    Private Sub RellenarGrid(Consulta As String)
 
 
         Dim valor As String()
@@ -96,7 +96,7 @@ Public Class frmListas
 
     Private Sub txt_Filtro_TextChanged(sender As Object, e As EventArgs) Handles txt_Filtro.TextChanged
         CargarLista()
-        RellenarCombo(Consulta)
+        RellenarGrid(Consulta)
     End Sub
 
     Private Sub frmListas_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing

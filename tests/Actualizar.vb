@@ -114,7 +114,7 @@ Public Class Actualizar
         Pulsar(Ventana, "cmd_Actualizar_Click")
         Sql("UPDATE planificacion_sala SET duracion = 480 WHERE trabajador1_id = 101")
         Dim Envio = Filas(Ventana, "Grid_Datos")
-        Pulsar(Ventana, "Button1_Click")
+        Pulsar(Ventana, "cmd_ActualizardeGestor_Click")
         Assert.Equal(40D, CDec(Valor("SELECT max(horas_contrato) FROM trabajador_horas_semanales WHERE codigo_productor = 1001")))
         Assert.Equal(35D, CDec(Valor("SELECT horas_propuesta FROM trabajadores_envio_unico WHERE codigo_trabajador = '1001' AND fecha >= date_trunc('month', now())")))
         Assert.Equal(Envio, Filas(Ventana, "Grid_Datos"))
@@ -138,7 +138,7 @@ Public Class Actualizar
         ' 1002 tiene dos bajas en el mes; 1001, que va antes, ninguna: la última de 1002 es la suya.
         Sql("INSERT INTO libra.rh_trabajador_alta_baja SELECT '1002', date_trunc('month', now()) + d, 'B' FROM (VALUES (interval '4 days'), (interval '19 days')) b(d)")
         Dim Ventana = Abrir()
-        Llamar(Ventana, "CrearTablaAltaBajaContratos2")
+        Llamar(Ventana, "CrearTablaAltaBajaContratosLibra")
         Assert.Equal(1L, Valor("SELECT count(*) FROM horarios.trabajador_contrato_libra WHERE codigo_trabajador = '1002' AND fecha_baja = date_trunc('month', now()) + interval '19 days'"))
         Ventana.Close()
     End Sub

@@ -109,7 +109,7 @@ Public Class Propuestas
 
         ' Las horas de esa semana cambian: la validación se anula y la fila sale en rojo.
         Sql("UPDATE planificacion_sala SET duracion = 480 WHERE trabajador1_id = 101")
-        Pulsar(Ventana, "Button1_Click")
+        Pulsar(Ventana, "cmd_ActualizardeGestor_Click")
         Otra = Abrir()
         Fila = CType(Campo(Otra, "Grid_Datos"), DataGridView).Rows(1)
         Assert.Equal("Red", Fila.DefaultCellStyle.BackColor.Name)

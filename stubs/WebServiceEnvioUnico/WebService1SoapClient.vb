@@ -191,7 +191,7 @@ Namespace WebServiceEnvioUnico
         End Function
 
         ' LIBRA.RH_TRABAJADOR_ALTA_BAJA: la última alta antes del mes de cada trabajador del centro, con su
-        ' primera baja del mes (la consulta strQueryLibra de CrearTablaAltaBajaContratos2).
+        ' primera baja del mes (la consulta strQueryLibra de CrearTablaAltaBajaContratosLibra).
         Public Function ObtenerAltas(ByVal FechaInicio As Date, ByVal FechaFin As Date, ByVal Centro As Integer, ByVal Pass As String) As DataTable
             Return BaseDatos.Tabla("SELECT alta.codigo_trabajador, fecha_alta, (CASE WHEN fecha_baja < fecha_alta THEN NULL ELSE fecha_baja END) fecha_baja FROM
                     (SELECT codigo_trabajador, max(fecha_validez) fecha_alta FROM libra.rh_trabajador_alta_baja WHERE tipo_fecha = 'A' AND fecha_validez < @p0 GROUP BY codigo_trabajador) alta
