@@ -7,7 +7,6 @@ Module AccesoBD
         Try
             Dim salida As String = ""
 
-            Dim request As New System.Net.Http.StringContent("cuerpo", System.Text.Encoding.UTF8, "application/json")
             Dim client As New HttpClient()
             Using (client)
                 System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
@@ -41,14 +40,14 @@ Module AccesoBD
     Function guardarDatosContratoVariacion_procedimiento_almacenado(Instalacion As Integer, cabecera As Rh_cnt_cab, propuesta As Rh_cnt_traba_contrat_horas, fecInicioVariacion As Date, fecFinVariacion As Date) As Long
         Dim lnCODIGO As Long
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
-        Dim empresa As String = propuesta.Codigo_empresa.ToString()
-        Dim delegacion As String = cabecera.Delegacion.ToString()
-        Dim dni As String = propuesta.Dni.ToString()
+        Dim empresa As String = propuesta.Codigo_empresa
+        Dim delegacion As String = cabecera.Delegacion
+        Dim dni As String = propuesta.Dni
         Dim fechaPagado As String = propuesta.Usuario_fecha_propuesta.ToString("dd/MM/yyyy")
-        Dim usuario_propuesta As String = propuesta.Usuario_propuesta.ToString()
+        Dim usuario_propuesta As String = propuesta.Usuario_propuesta
         Dim usuario_fecha_propuesta As String = propuesta.Usuario_fecha_propuesta.ToString("dd/MM/yyyy")
-        Dim subempresa As String = cabecera.Subempresa.ToString()
-        Dim codigo_trabajador As String = cabecera.Codigo_trabajador.ToString()
+        Dim subempresa As String = cabecera.Subempresa
+        Dim codigo_trabajador As String = cabecera.Codigo_trabajador
         Dim horas_jornada_completa As String = propuesta.Horas_jornada_completa.ToString().Replace(".", ",")
         Dim horas_contrato As String = propuesta.Horas_contrato.ToString().Replace(".", ",")
         Dim porc_horas As String = propuesta.Porc_horas.ToString().Replace(".", ",")
@@ -64,7 +63,7 @@ Module AccesoBD
         Dim fecha_inicio_increento_salarial As String
         Dim fecha_fin_incremento_salarial As String
         tiempo_parcial = propuesta.Tiempo_parcial
-        observaciones = propuesta.Observaciones.ToString()
+        observaciones = propuesta.Observaciones
         fecha_inicio_increento_salarial = fecInicioVariacion.ToString("dd/MM/yyyy")
         fecha_fin_incremento_salarial = fecFinVariacion.ToString("dd/MM/yyyy")
         lnCODIGO = ws.guardarDatosContratoVariacion(Instalacion, fecInicioVariacion, fecFinVariacion,
@@ -185,7 +184,6 @@ Module AccesoBD
 
     Function ObtenerFechaInicioContrato(ByVal CodProductor As String, Optional ByVal FechaFinContrato As String = "01/01/2100") As Date
         Dim Sql As String
-        Dim dt As Data.DataTable
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient()
         Dim Filtro As String = ""
         CodProductor = ws.DevolverString("SELECT NVL(CODIGO_PRODUCTOR,0) FROM HORARIOS.TRABAJADOR WHERE CODIGO_PRODUCTOR_A3 LIKE '" & CodProductor & "'", My.Settings.Password)
@@ -434,7 +432,6 @@ l0:
     End Function
 
     Function obtenerEstadoPropuesta(ByVal codigo_proceso As Long, ByVal fecha_proceso As Date) As String
-        Dim resEstado As String = ""
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
         Dim sql As String = "SELECT STATUS FROM LIBRA.RH_CNT_TRAB_CONTRAT_HORAS C WHERE C.CODIGO_PROCESO =" & codigo_proceso & " and TRUNC(C.CODIGO_FECHA) = TO_DATE('" & fecha_proceso.ToString("dd/MM/yyyy") & "', 'DD/MM/YYYY')"
         Return ws.DevolverString(sql, My.Settings.Password)
@@ -723,7 +720,7 @@ l0:
         'Pone los nuevos productores dados de alta. Los que no tienen contrato en Horarios
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
         Dim dt As DataTable
-        Dim Sql, CodProductor As String
+        Dim Sql As String
         Dim DiasSemana As Byte
 
         Sql = "SELECT CODIGO_PRODUCTOR,FECHA_INICIO,FECHA_FIN,FECHA_ALTA,FECHA_BAJA,DIAS FROM HORARIOS.TRABAJADOR_HORAS_SEMANALES TH
@@ -733,7 +730,6 @@ l0:
                         AND T.FECHA_ALTA >= TH.FECHA_INICIO AND T.FECHA_ALTA<= TH.FECHA_FIN"
         dt = ws.ObtenerTabla(Sql, My.Settings.Password)
         For C = 0 To dt.Rows.Count - 1
-            CodProductor = dt.Rows(C)("CODIGO_PRODUCTOR").ToString
             DiasSemana = DateDiff(DateInterval.Day, CDate(dt.Rows(C)("FECHA_ALTA")), CDate(dt.Rows(C)("FECHA_FIN")))  'Aquí tengo los días trabajados para semanas parciales
 
             DiasSemana = DiasSemana + 1
@@ -904,7 +900,6 @@ l0:
     Public Sub DesGloseVacaciones(Instalaciones As String, FiltroFecha As String)
         Dim Sql, SqlDelete, Sql3, MesSig, AnoSig As String
         Dim Dt As DataTable
-        Dim TrabajadorId As Long
         Dim FechaInicio, FechaFin, FechaAux, FechaFinMes As Date
         Dim C As Long
 
@@ -923,7 +918,6 @@ l0:
 
         For C = 0 To Dt.Rows.Count - 1
 
-            TrabajadorId = Dt.Rows(C)(0)
             FechaInicio = Dt.Rows(C)("FECHA_INICIO")
             FechaFin = Dt.Rows(C)("FECHA_FIN")
             If FechaInicio < "01/" & Mid(FiltroFecha, 1, 2) & "/" & Mid(FiltroFecha, 3, 4) Then
@@ -976,9 +970,7 @@ l0:
 
     Function ObtenerCodigoProductorBD(Trabajador_id) As String
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
-        Dim ValorVariable As String
-        ValorVariable = ws.DevolverString("SELECT CODIGO_PRODUCTOR FROM HORARIOS.TRABAJADOR WHERE TRABAJADOR_ID=" & Trabajador_id, My.Settings.Password)
-        Return ValorVariable
+        Return ws.DevolverString("SELECT CODIGO_PRODUCTOR FROM HORARIOS.TRABAJADOR WHERE TRABAJADOR_ID=" & Trabajador_id, My.Settings.Password)
     End Function
 #End Region
 
@@ -1140,8 +1132,7 @@ l0:
         ws.InsercionUpdate(Sql, My.Settings.Password)
     End Sub
     Public Sub GenerarCSV_Variables(FiltroFecha As String, Empresa As String, Instalaciones As String)
-        Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
-        Dim HorariosVariables As New List(Of HorariosVariables_DTO)
+        Dim HorariosVariables As List(Of HorariosVariables_DTO)
 
         Dim str As New System.Text.StringBuilder()
         Dim file As System.IO.StreamWriter
@@ -1198,7 +1189,7 @@ l0:
 
     Public Sub GenerarCSV_VariablesDesplazamiento(FiltroFecha As String, Empresa As String, Instalaciones As String)
         Dim ws As New WebServiceEnvioUnico.WebService1SoapClient
-        Dim HorariosVariables As New List(Of HorariosVariables_DTO)
+        Dim HorariosVariables As List(Of HorariosVariables_DTO)
 
         Dim str As New System.Text.StringBuilder()
         Dim file As System.IO.StreamWriter

@@ -44,9 +44,7 @@ Module Funciones
     End Function
 
     Public Function ObtenerDatosTrabajador(ByVal CodProductor As String, ByVal NombreCentro As String) As Trabajadores.DatosTrabajador
-        Dim d As Trabajadores.DatosTrabajador
-        d = BuscarTrabajador(CodProductor, NombreCentro)
-        Return d
+        Return BuscarTrabajador(CodProductor, NombreCentro)
     End Function
 
 
@@ -55,11 +53,9 @@ Module Funciones
         Dim obj As New WebServiceEnvioUnico.WebService1SoapClient
         Dim NivelFormativo As String = ""
         Dim CodigoNivel As String = ""
-        Dim SubEmpresa As String
         Dim t As DataTable
         Dim dat As New Trabajadores.DatosTrabajador
         Dim TrabajadorId As Long
-        SubEmpresa = obtenerSubEmpresa(ObtenerCodigoCentro(NombreCentro))
 
         'SE INTENTA OBTENER LOS DATOS DEL TRABAJADOR EN LIBRA
         sql = "SELECT T.CODIGO_TRABAJADOR,T.NOMBRE,T.PRIMER_APELLIDO,T.SEGUNDO_APELLIDO,T.DNI,T.FECHA_NACIMIENTO,T.MUNICIPIO,T.CODIGO_POSTAL,T.NUMERO_SS,N.NOMBRE NACIONALIDAD,N.CLAVE_NACIONALIDAD FROM LIBRA.RH_TRABAJADORES T, LIBRA.RH_NACIONALIDADES N WHERE  T.NACIONALIDAD=N.CLAVE_NACIONALIDAD AND T.CODIGO_TRABAJADOR = '" & TextoSQL(CodProductor) & "'"

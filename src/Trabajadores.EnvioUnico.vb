@@ -21,7 +21,7 @@ Partial Public Class Trabajadores
         CargarCboInstalaciones()
         CargarCboAnho()
         CargarcboGrupos()
-        version.Text = version.Text & " " & Application.ProductVersion.ToString
+        version.Text = version.Text & " " & Application.ProductVersion
         Laboral = False
         ' Laboral also widens the site grouping in ObtenerInstalaciones, not just the button.
         Laboral = PermisoParaEliminarPropuesta(CodUsuario)
@@ -188,9 +188,6 @@ Partial Public Class Trabajadores
 
         Dim DtDatos As DataTable
         Dim Fila() As String
-        Dim Meses As Double = 0
-        Dim Horas As Double = 0
-        Dim Porcentaje As Double
         Dim FechaMes As String
         Dim FiltroDepartamento As String
 
@@ -212,10 +209,8 @@ Partial Public Class Trabajadores
         DtDatos = WebService.ObtenerDatosEnvioUnico(FechaMes, Instalaciones, FiltroDepartamento, My.Settings.Password)
         Grid_Datos.Rows.Clear()
         Dim NumDatos As Integer
-        Dim contador As Double = 0
         Dim Baja As Boolean
         Dim FechaBaja As Date
-        Dim FechaInicioTratada As Date
         NumDatos = DtDatos.Rows.Count - 1
         For iLen = 0 To NumDatos
             Baja = False
@@ -228,11 +223,6 @@ Partial Public Class Trabajadores
                 If FechaBaja < PrimerDiaMes And IsNothing(FechaBaja) = False Then Baja = True
             End If
             If Not Baja Then
-                FechaInicioTratada = PrimerDiaMes
-                If FechaInicioTratada < DtDatos.Rows(iLen).Item("FECHA_INICIO") Then FechaInicioTratada = DtDatos.Rows(iLen).Item("FECHA_INICIO")
-
-                Porcentaje = Math.Round((contador / Horas) * 100, 2)
-
                 ' Thirteen cells in Grid_Datos column order. Cell 9 is the ENVIAR checkbox, which
                 ' starts unchecked.
                 ReDim Fila(12)
@@ -263,8 +253,6 @@ Partial Public Class Trabajadores
         Dim PorcentajeReduccion As Double
         Dim PorcentajeHorasJC As Double
         Dim DtDatos As DataTable
-        Dim CodTrabajador As String
-        Dim CodTrabajadorAnterior As String
         Dim PrimerDiaMes As Date
         Dim UltimoDiaMes As Date
         Dim FechaInicio As Date
@@ -278,15 +266,12 @@ Partial Public Class Trabajadores
         PrimerDiaMes = CDate("01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo())
         FechaInicio = PrimerDiaMes
 
-        CodTrabajador = ""
-        CodTrabajadorAnterior = ""
         Dim Media1 As Integer
         Dim Media2 As Integer
         Dim PorcentajeMesJc As Double
         Dim NumDatos As Integer
         NumDatos = DtDatos.Rows.Count - 1
         For iLen = 0 To NumDatos
-            CodTrabajador = DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString
             FechaInicioOriginal = DtDatos.Rows(iLen).Item("FECHA_ALTA")
             UltimoDiaMes = DtDatos.Rows(iLen).Item("FECHA_BAJA")
 
@@ -376,13 +361,9 @@ Partial Public Class Trabajadores
                     Instruccion += "," & Replace(DtDatos.Rows(iLen).Item("HORAS_EXTRA").ToString, ",", ".") & "," & Replace(PorcentajeMesJc, ",", ".") & "," & Replace(PorcentajeJC, ",", ".") & ""
                     Instruccion += ",'" & Replace(DtDatos.Rows(iLen).Item("DNI").ToString, "'", "''") & "'," & DtDatos.Rows(iLen).Item("CENTRO_ID") & "," & Replace(HorasJC, ",", ".") & "," & ObtenerFechaOracle(UltimoDiaMes) & "," & Replace(HorasPorcentaje, ",", ".") & "
                               ," & Replace(PorcentajeReduccion, ",", ".") & "," & Replace(PorcentajeHorasJC, ",", ".") & ",'" & Replace(DtDatos.Rows(iLen).Item("TIPO").ToString, "'", "''") & "')"
-                    Dim Resultado As String
-
-                    Resultado = WebService.InsercionUpdate(Instruccion, My.Settings.Password)
+                    WebService.InsercionUpdate(Instruccion, My.Settings.Password)
                 End If
             End If
-
-            CodTrabajadorAnterior = CodTrabajador
         Next
 
     End Sub

@@ -243,7 +243,6 @@ Partial Public Class Trabajadores
         Dim sabado As String
         Dim domingo As String
         Dim InicioMensualJornadaReducida As String
-        Dim horasSemana As Double
         Dim Comparativa As String
         Dim totalMensualHorasPorctAnterior As String
 
@@ -494,7 +493,7 @@ Partial Public Class Trabajadores
                 If Not IsNothing(iCodTrab) Then
                     ' Fields are joined with ";" and nothing is quoted, so a ";" inside a name
                     ' would shift every later column.
-                    archivo = CStr(iCodEmpresa) & ";" & iCodTrab & ";" & NomTrab _
+                    archivo = iCodEmpresa & ";" & iCodTrab & ";" & NomTrab _
                     & ";" & respFest & ";" & InicioMensualJornadaReducida & ";" & FechaFin _
                     & ";" & tipoJorn _
                     & ";" & lunes & ";" & martes & ";" & miercoles _
@@ -526,13 +525,13 @@ Partial Public Class Trabajadores
                     End Select
 
                 Else
-                    horasSemana = AccesoBD.ObtenerHorasContrato(iCodTrab, totalContratadoReduccion, FechaFin_Dt)
+                    AccesoBD.ObtenerHorasContrato(iCodTrab, totalContratadoReduccion, FechaFin_Dt)
                 End If
 
                 If Not IsNothing(iCodTrab) Then
-                    archivo_HorasPactadas = CStr(iCodEmpresa) & ";" & iCodTrab & ";" & NomTrab _
+                    archivo_HorasPactadas = iCodEmpresa & ";" & iCodTrab & ";" & NomTrab _
                     & ";" & InicioMensualJornadaReducida & ";" & Comparativa _
-                    & ";" & CStr(totalContratadoReduccion) & ";" & totalMensualHorasPorctAnterior _
+                    & ";" & totalContratadoReduccion & ";" & totalMensualHorasPorctAnterior _
                     & ";" & totalMensualHorasPorctAnterior & ";" & totalMensualHorasPorctAnterior
                     sLineaPlana_HorasPactadas.AppendLine(archivo_HorasPactadas)
                 End If

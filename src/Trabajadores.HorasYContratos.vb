@@ -7,28 +7,16 @@ Partial Public Class Trabajadores
 
     Private Sub CargarGridHorasExtras(Instalaciones As String)
         Dim QueryInsercionHrsExtraExtra As String
-        Dim Mes As String
-        Dim Año As String
         Dim DtHorasExtras As DataTable
         Dim Query As String
-        Dim DtTodos As DataTable
         Dim QueryObtenerHoras As String
         Dim Fila() As String
         Dim DNITrabajador As String
-        Dim CentroId As String
-        Dim CodProductor As String
         Dim PorcentajeJC As Double
         Dim DescripcionConcepto As String
-        Dim FechaComp As String
 
 
-        Mes = ObtenerMesCombo()
-        Año = ObtenerAnhoCombo()
         FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
-        CentroId = Funciones.ObtenerCodigoCentro(cbo_Instalacion.Text)
-
-
-        FechaComp = "01" & FiltroFecha
 
         ''-----------------
         ''------ BORRADO DE LA TABLA DE HORAS EXTRAS
@@ -234,7 +222,6 @@ Partial Public Class Trabajadores
 
     Private Sub CrearTablaAltaBajaContratosLibra()
         Dim strQueryLibra As String
-        Dim strQueryBorrado As String
         Dim FechaInicioBaja As String
         Dim QueryInsercion As String
         Dim Query As String
@@ -317,7 +304,6 @@ Partial Public Class Trabajadores
     Private Sub CrearTablaAltaBajaContratos(Instalaciones As String)
         Dim strQueryLibra As String
         Dim strQueryBorrado As String
-        Dim FechaInicioBaja As DateTime
         Dim QueryInsercion As String
         Dim FechaInicio, FechaFin As DateTime
 
@@ -343,7 +329,7 @@ Partial Public Class Trabajadores
 
         QueryInsercion = "INSERT INTO HORARIOS.TRABAJADOR_CONTRATO_LIBRA(CODIGO_TRABAJADOR,FECHA_ALTA,FECHA_BAJA) " & strQueryLibra
 
-        Dim DtIncidencias As String = WebService.InsercionUpdate(QueryInsercion, My.Settings.Password)
+        WebService.InsercionUpdate(QueryInsercion, My.Settings.Password)
 
     End Sub
 

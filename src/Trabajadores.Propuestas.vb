@@ -22,15 +22,13 @@ Partial Public Class Trabajadores
             End If
         Next
 
-        MsgBox(CStr(TotalEnviados) & " Horarios Validados", MsgBoxStyle.OkCancel)
+        MsgBox(TotalEnviados & " Horarios Validados", MsgBoxStyle.OkCancel)
     End Sub
 
     Private Function EnviarPropuesta(ByVal CodProductor As String, ByVal Horas As Double, ByVal DNI As String, ByVal FechaPropuesta As Date) As Long
 
-        Dim idSolicitud As String = ""
         Dim idDocumento As Long
         Dim CodigoProcesoExito As Long
-        Dim Resultado As Boolean
 
         Dim cabecera = New Rh_cnt_cab
         Dim contrato_horas = New Rh_cnt_traba_contrat_horas
@@ -59,16 +57,11 @@ Partial Public Class Trabajadores
     End Function
 
     Private Sub GuardarDatos_Rh_Cnt_Cab(ByRef cabecera As Rh_cnt_cab, ByRef contrato_horas As Rh_cnt_traba_contrat_horas, ByVal idTrabajador As String, ByVal CodProductor As String, ByVal Horas As Double, ByVal Dni As String)
-        Dim DatosCentro = New DatosCentroTrabajo
-        DatosCentro = ObtenerDatos_CentroTrabajo(ObtenerCodigoCentro(cbo_Instalacion.Text))
+        Dim DatosCentro = ObtenerDatos_CentroTrabajo(ObtenerCodigoCentro(cbo_Instalacion.Text))
         Dim DatosTrabajador = ObtenerDatosTrabajador(CodProductor, cbo_Instalacion.Text)
 
-        Dim Categoria = "01"
         Dim TipoOperacion = "04"
-        Dim mes = Format(Now, "MM").ToUpper
-        Dim Anio = Format(Now, "yyyy")
         Dim Fecha_Actual = cabecera.Codigo_fecha
-        Dim Observaciones = ""
         cabecera.Status = "20"
         contrato_horas.Status = "20"
         cabecera.Delegacion = obtenerDelegacion(ObtenerCodigoCentro(cbo_Instalacion.Text))
@@ -89,15 +82,14 @@ Partial Public Class Trabajadores
         Dim HorasConvenio As Double
         HorasConvenio = ObtenerHorasConvenio(CodProductor, Fecha_Actual)
         contrato_horas.Horas_jornada_completa = HorasConvenio
-        Dim consultaEmite As Boolean = False
         Try
-            contrato_horas.Horas_contrato = Convert.ToDouble(Horas)
+            contrato_horas.Horas_contrato = Horas
         Catch
-            contrato_horas.Horas_contrato = Convert.ToDouble(0)
+            contrato_horas.Horas_contrato = 0
         End Try
-        If HorasConvenio <> 0 Then contrato_horas.Porc_horas = Convert.ToDouble((Convert.ToDouble(contrato_horas.Horas_contrato) / HorasConvenio) * 100) Else contrato_horas.Porc_horas = Convert.ToDouble(0)
+        If HorasConvenio <> 0 Then contrato_horas.Porc_horas = contrato_horas.Horas_contrato / HorasConvenio * 100 Else contrato_horas.Porc_horas = 0
 
-        If CDbl(contrato_horas.Horas_contrato) < HorasConvenio Then
+        If contrato_horas.Horas_contrato < HorasConvenio Then
             contrato_horas.Tiempo_parcial = True
         Else
             contrato_horas.Tiempo_parcial = False
@@ -107,7 +99,6 @@ Partial Public Class Trabajadores
 
     Private Function guardarDatosContratoVariacion(ByVal idDocumento As Long, ByRef cabecera As Rh_cnt_cab, ByRef contrato_horas As Rh_cnt_traba_contrat_horas, ByVal fecInicioVariacion As Date, ByVal fecFinVariacion As Date, ByRef CodigoProceso As Long, Optional ByVal ismanual As Boolean = False) As Boolean
         Dim resultadofinal As Boolean
-        Dim idSolicitud As String = ""
         Dim Codigo_proceso As Long
         Dim result As Boolean = False
         'Se va a generar un numero de proceso para asociar todo lo que se genere aqui
@@ -152,7 +143,6 @@ Partial Public Class Trabajadores
         Dim resultado As Boolean = False
 
         Dim instruccion As String = ""
-        Dim sel As String = ""
         Dim pFecha_propuesta As String = ""
         Dim pFecha_Validez As String = ""
         Dim pUsuario_fecha_propuesta As String = ""
@@ -190,7 +180,6 @@ Partial Public Class Trabajadores
         Dim pFecha_propuesta As String = ""
         Dim pFecha_Validez As String = ""
         Dim pUsuario_fecha_propuesta As String = ""
-        Dim Concat_horas As String = ""
         Dim tiempoParcial As String = ""
 
         Try
@@ -318,7 +307,6 @@ Partial Public Class Trabajadores
     Private Sub ColoreaGridPactados()
         Dim dtpactados As DataTable
         Dim c As Integer
-        Dim i As Integer
         FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
         Dim Instalaciones As String = ObtenerInstalaciones(ObtenerCodigoCentro(cbo_Instalacion.Text))
         dtpactados = WebService.ColoreaGridPactados(FiltroFecha, Instalaciones, My.Settings.Password)
@@ -360,7 +348,6 @@ Partial Public Class Trabajadores
         Dim dtpactados As DataTable
         Dim row As String()
         FiltroFecha = ObtenerMesCombo() & ObtenerAnhoCombo()
-        Dim FiltroCentroTrabajo As String = ObtenerCodigoCentro(cbo_Instalacion.Text)
         dtpactados = WebService.CargarDiasTrabajados(FiltroFecha, Instalaciones, My.Settings.Password)
 
         grid_DiasTrabajados.Rows.Clear()

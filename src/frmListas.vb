@@ -68,7 +68,7 @@ Public Class frmListas
 
         For fila As Integer = 0 To datos.Rows.Count - 1
             valor = {datos.Rows(fila)(0), datos.Rows(fila)(1), datos.Rows(fila)(2).ToString}
-            DataGrid.Rows.Add((valor))
+            DataGrid.Rows.Add(valor)
 
         Next
 
