@@ -148,7 +148,7 @@ Module Funciones
     End Function
     Public Function ObtenerHorasFiniquito(HorasContrato As Double, FechaInicioContrato As Date, FechaFinContrato As Date, ByRef NumeroDiasSemana As Byte) As Double
         NumeroDiasSemana = FechaFinContrato.DayOfWeek
-        If NumeroDiasSemana = 0 Then
+        If NumeroDiasSemana = DayOfWeek.Sunday Then
             NumeroDiasSemana = 7
         End If
         If NumeroDiasSemana = 7 Then

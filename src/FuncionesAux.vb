@@ -33,18 +33,18 @@ Module FuncionesAux
     As DateTime
         'DayOfWeek specifies the day of the week.
         Dim culture As CultureInfo = CultureInfo.InvariantCulture
-        Dim firstDayOfWeek As DayOfWeek = culture.Calendar.GetDayOfWeek(currentDate)
+        Dim currentDayOfWeek As DayOfWeek = culture.Calendar.GetDayOfWeek(currentDate)
 
         'Calculate the date of the Monday of the same week.
         Dim dayDiff(6) As Integer
-        dayDiff(0) = 6      'DayOfWeek.Sunday = 0 
-        dayDiff(1) = 0      'DayOfWeek.Monday = 1  
-        dayDiff(2) = 1      'DayOfWeek.Tuesday = 2
-        dayDiff(3) = 2      'DayOfWeek.Wednesday = 3
-        dayDiff(4) = 3      'DayOfWeek.Thursday = 4 
-        dayDiff(5) = 4      'DayOfWeek.Friday = 5
-        dayDiff(6) = 5      'DayOfWeek.Saturday = 6
-        Dim toSubtract As TimeSpan = New TimeSpan(dayDiff(firstDayOfWeek), 0, 0, 0)
+        dayDiff(DayOfWeek.Sunday) = 6
+        dayDiff(DayOfWeek.Monday) = 0
+        dayDiff(DayOfWeek.Tuesday) = 1
+        dayDiff(DayOfWeek.Wednesday) = 2
+        dayDiff(DayOfWeek.Thursday) = 3
+        dayDiff(DayOfWeek.Friday) = 4
+        dayDiff(DayOfWeek.Saturday) = 5
+        Dim toSubtract As TimeSpan = New TimeSpan(dayDiff(currentDayOfWeek), 0, 0, 0)
         Return (currentDate.Subtract(toSubtract))
     End Function
 
