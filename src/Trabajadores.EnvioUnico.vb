@@ -254,7 +254,7 @@ Partial Public Class Trabajadores
         Dim PorcentajeHorasJC As Double
         Dim DtDatos As DataTable
         Dim PrimerDiaMes As Date
-        Dim UltimoDiaMes As Date
+        Dim FechaBaja As Date
         Dim FechaInicio As Date
         Dim HorasPorcentaje As Double
         Dim Instruccion As String
@@ -266,16 +266,16 @@ Partial Public Class Trabajadores
         PrimerDiaMes = CDate("01/" & ObtenerMesCombo() & "/" & ObtenerAnhoCombo())
         FechaInicio = PrimerDiaMes
 
-        Dim Media1 As Integer
-        Dim Media2 As Integer
-        Dim PorcentajeMesJc As Double
+        Dim Dias As Integer
+        Dim DiasContrato As Integer
+        Dim HorasPropuesta As Double
         Dim NumDatos As Integer
         NumDatos = DtDatos.Rows.Count - 1
         For iLen = 0 To NumDatos
             FechaInicioOriginal = DtDatos.Rows(iLen).Item("FECHA_ALTA")
-            UltimoDiaMes = DtDatos.Rows(iLen).Item("FECHA_BAJA")
+            FechaBaja = DtDatos.Rows(iLen).Item("FECHA_BAJA")
 
-            HorasContrato = ObtenerHorasContrato(DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString, HorasJC, UltimoDiaMes)
+            HorasContrato = ObtenerHorasContrato(DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString, HorasJC, FechaBaja)
 
             PorcentajeJC = 0
             ' Workers starting after the end of the selected month get no row.
@@ -285,32 +285,32 @@ Partial Public Class Trabajadores
 
                 ' An empty MEDIA1 or zero/negative DIAS gives a zero average.
                 If String.IsNullOrEmpty(DtDatos.Rows(iLen).Item("MEDIA1").ToString) Then
-                    PorcentajeMesJc = 0
+                    HorasPropuesta = 0
                 Else
                     If DtDatos.Rows(iLen).Item("DIAS") <= 0 Then
-                        PorcentajeMesJc = 0
+                        HorasPropuesta = 0
                     Else
-                        Media1 = DtDatos.Rows(iLen).Item("DIAS").ToString
-                        Media2 = DateDiff(DateInterval.Day, FechaInicioOriginal, UltimoDiaMes) + 1
+                        Dias = DtDatos.Rows(iLen).Item("DIAS").ToString
+                        DiasContrato = DateDiff(DateInterval.Day, FechaInicioOriginal, FechaBaja) + 1
                         ' With seven or fewer recorded days, a contract span of up to seven days
                         ' (start to leave, both inclusive, e.g. day 3 to day 9 is 7) takes the
                         ' contract hours. A longer span divides MEDIA1 by the recorded days.
-                        If Media1 <= 7 Then
-                            If Media2 <= 7 Then
-                                PorcentajeMesJc = HorasContrato
+                        If Dias <= 7 Then
+                            If DiasContrato <= 7 Then
+                                HorasPropuesta = HorasContrato
                             Else
-                                PorcentajeMesJc = Round(DtDatos.Rows(iLen).Item("MEDIA1") / Media1, 2)
+                                HorasPropuesta = Round(DtDatos.Rows(iLen).Item("MEDIA1") / Dias, 2)
                             End If
                         Else
                             ' Daily average of the recorded hours, e.g. MEDIA1 150 over DIAS 30
                             ' gives 5. It snaps to the contract hours when it is within 0.24 of
                             ' HorasJC and is either within 0.24 of the contract hours or above
                             ' HorasJC, e.g. 7.9 against 8 and 8 gives 8.
-                            PorcentajeMesJc = Round(DtDatos.Rows(iLen).Item("MEDIA1") / DtDatos.Rows(iLen).Item("DIAS"), 2)
+                            HorasPropuesta = Round(DtDatos.Rows(iLen).Item("MEDIA1") / DtDatos.Rows(iLen).Item("DIAS"), 2)
 
-                            If Abs(PorcentajeMesJc - HorasJC) < 0.24 Then
-                                If Abs(HorasContrato - PorcentajeMesJc) < 0.24 Or PorcentajeMesJc > HorasJC Then
-                                    PorcentajeMesJc = HorasContrato
+                            If Abs(HorasPropuesta - HorasJC) < 0.24 Then
+                                If Abs(HorasContrato - HorasPropuesta) < 0.24 Or HorasPropuesta > HorasJC Then
+                                    HorasPropuesta = HorasContrato
                                 End If
                             End If
                         End If
@@ -324,7 +324,7 @@ Partial Public Class Trabajadores
                 Else
                     ' Average as a share of HorasJC, e.g. 6 over 8 gives 75. A zero HorasJC gives
                     ' 0 so the division is never by zero.
-                    PorcentajeJC = Round((PorcentajeMesJc / HorasJC) * 100, 2)
+                    PorcentajeJC = Round((HorasPropuesta / HorasJC) * 100, 2)
                 End If
 
                 FechaInicio = PrimerDiaMes
@@ -358,8 +358,8 @@ Partial Public Class Trabajadores
                     ' Numbers are concatenated in the current culture, so decimal commas are
                     ' turned into dots for the SQL text. Text values have their quotes doubled.
                     Instruccion += "(" & ObtenerFechaOracle(FechaInicio) & ",'" & Replace(DtDatos.Rows(iLen).Item("CODIGO_PRODUCTOR").ToString, "'", "''") & "'," & ObtenerFechaOracle(FechaInicioOriginal) & "," & Replace(HorasContrato, ",", ".") & ""
-                    Instruccion += "," & Replace(DtDatos.Rows(iLen).Item("HORAS_EXTRA").ToString, ",", ".") & "," & Replace(PorcentajeMesJc, ",", ".") & "," & Replace(PorcentajeJC, ",", ".") & ""
-                    Instruccion += ",'" & Replace(DtDatos.Rows(iLen).Item("DNI").ToString, "'", "''") & "'," & DtDatos.Rows(iLen).Item("CENTRO_ID") & "," & Replace(HorasJC, ",", ".") & "," & ObtenerFechaOracle(UltimoDiaMes) & "," & Replace(HorasPorcentaje, ",", ".") & "
+                    Instruccion += "," & Replace(DtDatos.Rows(iLen).Item("HORAS_EXTRA").ToString, ",", ".") & "," & Replace(HorasPropuesta, ",", ".") & "," & Replace(PorcentajeJC, ",", ".") & ""
+                    Instruccion += ",'" & Replace(DtDatos.Rows(iLen).Item("DNI").ToString, "'", "''") & "'," & DtDatos.Rows(iLen).Item("CENTRO_ID") & "," & Replace(HorasJC, ",", ".") & "," & ObtenerFechaOracle(FechaBaja) & "," & Replace(HorasPorcentaje, ",", ".") & "
                               ," & Replace(PorcentajeReduccion, ",", ".") & "," & Replace(PorcentajeHorasJC, ",", ".") & ",'" & Replace(DtDatos.Rows(iLen).Item("TIPO").ToString, "'", "''") & "')"
                     WebService.InsercionUpdate(Instruccion, My.Settings.Password)
                 End If
