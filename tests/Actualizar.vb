@@ -1,4 +1,4 @@
-' Issue «Actualizar: the month's refresh and its six tabs».
+' Actualizar: el recálculo del mes y sus seis pestañas.
 <Collection("Formularios")>
 Public Class Actualizar
 

@@ -1,4 +1,4 @@
-' Issue «The detail windows and the worker list».
+' Las ventanas de detalle y la lista de trabajadores.
 <Collection("Formularios")>
 Public Class Detalles
 

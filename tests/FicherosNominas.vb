@@ -1,4 +1,4 @@
-' Issue «Payroll files: Ficheros Nóminas, Gastos Desplazamiento Todos and Plus Festivo».
+' Los ficheros de nóminas: Ficheros Nóminas, Gastos Desplazamiento Todos y Plus Festivo.
 <Collection("Formularios")>
 Public Class FicherosNominas
 

@@ -1,4 +1,4 @@
-' Issue «Build, start, sign in and open the main window»: el inicio, el acceso y la ventana principal.
+' El inicio, el acceso y la ventana principal.
 <Collection("Formularios")>
 Public Class InicioSesion
 

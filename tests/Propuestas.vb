@@ -1,4 +1,4 @@
-' Issue «Validar, Eliminar Propuesta and the Envío Único detail window».
+' Validar, Eliminar Propuesta y la ventana de detalle del Envío Único.
 <Collection("Formularios")>
 Public Class Propuestas
 
